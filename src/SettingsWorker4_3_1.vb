@@ -1,0 +1,65 @@
+Imports Microsoft.Win32
+Imports Zalrovan.Mos.Mos2019.Core
+
+''' <summary>
+''' Saves and restores the VBAWarnings registry value per mode.
+''' </summary>
+Public Class SettingsWorker4_3_1
+    Inherits AbstractSettingsWorker
+
+    Protected Overrides Sub BackupSettingsInner(ByVal mode As AbstractSettingsWorker.RestoreMode)
+        Dim keepEdit = WordRegistry(Of Integer).VBAWarnings.GetRegistoryInfo()
+        Dim value As New Values With {
+                .VBAWarnings = keepEdit.Value
+            }
+        Select Case mode
+            Case RestoreMode.Normal
+                _userValues = value
+            Case RestoreMode.Work
+                _workValues = value
+        End Select
+    End Sub
+
+    Protected Overrides Sub RemoveBackupSettingsInner(ByVal mode As AbstractSettingsWorker.RestoreMode)
+        Select Case mode
+            Case RestoreMode.Normal
+                _userValues = Nothing
+            Case RestoreMode.Work
+                _workValues = Nothing
+        End Select
+    End Sub
+
+    Protected Overrides Sub RemoveSettingsInner()
+        ' The value written for the task is read back into _userValues. This replaces any Normal
+        ' backup, so a later Normal restore writes this value.
+        WordRegistry(Of Integer).VBAWarnings.SetValueToRegistry(2)
+        Dim keepEdit = WordRegistry(Of Integer).VBAWarnings.GetRegistoryInfo()
+        Dim value As New Values With {
+                .VBAWarnings = keepEdit.Value
+            }
+        _userValues = value
+
+    End Sub
+
+    Protected Overrides Sub RestoreSettingsInner(ByVal mode As AbstractSettingsWorker.RestoreMode)
+        Dim values As Values = Nothing
+        Select Case mode
+            Case RestoreMode.Normal
+                values = _userValues
+            Case RestoreMode.Work
+                values = _workValues
+        End Select
+        ' With no backup, the value falls back to 2, the same value used during a task.
+        If values Is Nothing Then
+            WordRegistry(Of Integer).VBAWarnings.SetValueToRegistry(2)
+            Return
+        End If
+        WordRegistry(Of Integer).VBAWarnings.SetValueToRegistry(values.VBAWarnings)
+    End Sub
+
+    Private Class Values
+        Public VBAWarnings As Integer
+    End Class
+    Private Shared _userValues As Values
+    Private Shared _workValues As Values
+End Class
