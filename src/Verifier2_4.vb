@@ -125,7 +125,7 @@ Public Class Verifier2_4_1
     Private Function GetRunsText(Runs As IEnumerable(Of Run)) As String
 
         ' StringBuilder作成
-        Dim sb As New Text.StringBuilder
+        Dim sb As New System.Text.StringBuilder
 
         ' Runs holding only a field marker add no text. The instruction and result runs supply
         ' the compared string.

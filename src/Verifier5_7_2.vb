@@ -38,7 +38,7 @@ Public Class Verifier5_7_2
             Dim daCategory As DocumentFormat.OpenXml.Wordprocessing.Category = tDocPartProperties.Category
             ' A missing Category, Gallery or Val raises NullReferenceException rather than
             ' returning False.
-            If Not daCategory.Gallery.Val.Value.Equals(DocumentFormat.OpenXml.Wordprocessing.DocPartGalleryValues.CustomWatermarks) Then Return False
+            If Not daCategory.Gallery.Val.Value.Equals(DocumentFormat.OpenXml.Wordprocessing.DocPartGalleryValues.CustomWatermark) Then Return False
             'ページ
             Dim daBehavior As DocumentFormat.OpenXml.Wordprocessing.Behavior = tDocPartProperties.Behaviors. _
                 Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Behavior).FirstOrDefault()
