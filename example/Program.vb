@@ -5,13 +5,16 @@ Imports System.Reflection
 ''' </summary>
 Public Module Program
 
-    Private Const Usage As String = "usage: verify <VerifierClass> <work file> <answer file> [TestMode]"
+    Private Const Usage As String = "usage: verify <VerifierClass> <work file> <answer file> [TestMode]" & vbLf &
+        "       settings <SettingsWorkerClass> [user|work]"
 
     Public Function Main(args As String()) As Integer
         Trace.Listeners.Add(New ConsoleTraceListener(True))
         Select Case args.FirstOrDefault()
             Case "verify"
                 If args.Length >= 4 Then Return Verify(args(1), args(2), args(3), args.ElementAtOrDefault(4))
+            Case "settings"
+                If args.Length >= 2 Then Return Settings(args(1), args.ElementAtOrDefault(2), AddressOf Console.ReadLine)
         End Select
         Console.Error.WriteLine(Usage)
         Return 64
@@ -43,5 +46,37 @@ Public Module Program
         End Select
         Return result
     End Function
+
+    ''' <summary>
+    ''' 問題の設定を、バックアップ、問題の設定、（受験者の作業）、復元、バックアップの削除の順に行い、各段階の値とファイルを表示します。
+    ''' </summary>
+    ''' <param name="waitForTask">受験者の作業の間、待ちます。</param>
+    Public Function Settings(className As String, modeName As String, waitForTask As Action) As Integer
+        Dim mode = If(modeName Is Nothing, AbstractSettingsWorker.RestoreMode.User, CType([Enum].Parse(GetType(AbstractSettingsWorker.RestoreMode), modeName, True), AbstractSettingsWorker.RestoreMode))
+        Dim worker As AbstractSettingsWorker = CreatePlugin(className)
+        PrintSettings("before")
+        worker.BackupSettings(mode)
+        worker.RemoveSettings()
+        PrintSettings("during the task")
+        Console.WriteLine("Press Enter when the task is done.")
+        waitForTask()
+        worker.RestoreSettings(mode)
+        worker.RemoveBackupSettings(mode)
+        PrintSettings("after")
+        Return 0
+    End Function
+
+    Private Sub PrintSettings(stepName As String)
+        Console.WriteLine($"[{stepName}]")
+        Dim registry = {("VBAWarnings", WordRegistry(Of Integer).VBAWarnings), ("AccessVBOM", WordRegistry(Of Integer).AccessVBOM),
+            ("DeveloperTools", WordRegistry(Of Integer).DeveloperTools), ("AutosaveInterval", WordRegistry(Of Integer).AutosaveInterval),
+            ("KeepUnsavedChanges", WordRegistry(Of Integer).KeepUnsavedChanges)}
+        Console.WriteLine("  " & String.Join(" ", registry.Select(Function(r) $"{r.Item1}={r.Item2.GetRegistoryInfo().Value}")))
+        Dim appData = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
+        For Each folder In {"Microsoft\Document Building Blocks\1041\16", "Microsoft\Templates\Document Themes", "Microsoft\Templates\Document Themes\Theme Colors"}
+            Dim files = New DirectoryInfo(Path.Combine(appData, folder))
+            Console.WriteLine($"  {folder}: {If(files.Exists, String.Join(", ", files.GetFiles().Select(Function(f) f.Name)), "(no folder)")}")
+        Next
+    End Sub
 
 End Module
