@@ -11,6 +11,12 @@ Public MustInherit Class AbstractWordprocessingDocumentVerifier
     ''' <summary>解答ファイル</summary>
     Protected ReadOnly Property AnswerDocument As WordprocessingDocument
 
+    ''' <summary>作業ファイルの状態を持つ Word（試験プログラムが渡します）</summary>
+    Public Property WorkOfficeManager As Word16Manager
+
+    ''' <summary>検証する問題（試験プログラムが渡します）</summary>
+    Public Property TaskRow As TaskRow
+
     ''' <summary>実テストで <see cref="VerifyInnerMistake"/> も合格を要するか</summary>
     Protected Overridable ReadOnly Property IsNeedMistakeCheckAtReal As Boolean
         Get

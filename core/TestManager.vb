@@ -44,10 +44,24 @@ Public Class RealTestContent
     Inherits TestContent
 
     Public Property CurrentProjectId As Integer
+
+    ''' <summary>実提出時のプロジェクトごとの作業ファイルの最終状態</summary>
+    Public ReadOnly Property LastStatuses As New Dictionary(Of ProjectRow, Word16Manager.Word15Status)
 End Class
 
 ''' <summary>問題（タスク）</summary>
 Public Class TaskRow
-    Public Property ProjectId As Integer
+    Public Property ProjectRow As ProjectRow
     Public Property Number As Integer
+
+    Public ReadOnly Property ProjectId As Integer
+        Get
+            Return ProjectRow.ProjectId
+        End Get
+    End Property
+End Class
+
+''' <summary>プロジェクト</summary>
+Public Class ProjectRow
+    Public Property ProjectId As Integer
 End Class

@@ -6,7 +6,8 @@ Imports System.Reflection
 Public Module Program
 
     Private Const Usage As String = "usage: verify <VerifierClass> <work file> <answer file> [TestMode]" & vbLf &
-        "       settings <SettingsWorkerClass> [user|work]"
+        "       settings <SettingsWorkerClass> [user|work]" & vbLf &
+        "       startup <StartupWorkerClass> <projectId> <document> [TestMode]"
 
     Public Function Main(args As String()) As Integer
         Trace.Listeners.Add(New ConsoleTraceListener(True))
@@ -15,6 +16,8 @@ Public Module Program
                 If args.Length >= 4 Then Return Verify(args(1), args(2), args(3), args.ElementAtOrDefault(4))
             Case "settings"
                 If args.Length >= 2 Then Return Settings(args(1), args.ElementAtOrDefault(2), AddressOf Console.ReadLine)
+            Case "startup"
+                If args.Length >= 4 Then Return Startup(args(1), CInt(args(2)), args(3), args.ElementAtOrDefault(4))
         End Select
         Console.Error.WriteLine(Usage)
         Return 64
@@ -26,16 +29,27 @@ Public Module Program
         Return Activator.CreateInstance(plugin.GetType("Zalrovan.Mos.Word2019Ex." & className, True))
     End Function
 
-    ''' <summary>試験の内容を設定します。練習モード以外は本番の内容です。</summary>
-    Public Sub SetTestContent(modeName As String)
+    ''' <summary>プロジェクトの問題を実行中にします。練習モード以外は本番の内容です。</summary>
+    Public Function SetTestContent(modeName As String, projectId As Integer) As TaskRow
         Dim mode = If(modeName Is Nothing, TestMode.Practice, CType([Enum].Parse(GetType(TestMode), modeName, True), TestMode))
-        TestManager.Instance.CurrentTestContent = If(mode = TestMode.Practice, New PracticeTestContent(), New RealTestContent With {.TestMode = mode})
-    End Sub
+        Dim task As New TaskRow With {.ProjectRow = New ProjectRow With {.ProjectId = projectId}}
+        TestManager.Instance.CurrentTestContent = If(mode = TestMode.Practice, New PracticeTestContent With {.CurrentTask = task},
+            New RealTestContent With {.TestMode = mode, .CurrentProjectId = projectId})
+        Return task
+    End Function
 
     ''' <summary>問題を検証し、結果を表示します。戻り値は検証の終了コードです。</summary>
     Public Function Verify(className As String, workFile As String, answerFile As String, modeName As String) As Integer
-        SetTestContent(modeName)
+        Dim task = SetTestContent(modeName, 0)
         Dim verifier As AbstractWordprocessingDocumentVerifier = CreatePlugin(className)
+        verifier.TaskRow = task
+        If File.Exists(workFile) Then
+            ' 作業ファイルを Word で開いて状態を取ります（本番では実提出時のプロジェクトの状態）。
+            verifier.WorkOfficeManager = New Word16Manager()
+            verifier.WorkOfficeManager.Open(Path.GetFullPath(workFile))
+            Dim status = verifier.WorkOfficeManager.TakeStatus()
+            TryCast(TestManager.Instance.CurrentTestContent, RealTestContent)?.LastStatuses.Add(task.ProjectRow, status)
+        End If
         Dim result = verifier.Verify(Path.GetFullPath(workFile), Path.GetFullPath(answerFile))
         Select Case result
             Case 0 : Console.WriteLine("PASS")
@@ -78,5 +92,20 @@ Public Module Program
             Console.WriteLine($"  {folder}: {If(files.Exists, String.Join(", ", files.GetFiles().Select(Function(f) f.Name)), "(no folder)")}")
         Next
     End Sub
+
+    ''' <summary>文書を Word で開き、プロジェクトの準備をして Word の状態を表示し、準備を戻します。</summary>
+    Public Function Startup(className As String, projectId As Integer, document As String, modeName As String) As Integer
+        SetTestContent(modeName, projectId)
+        Dim worker As AbstractWordStartupWorker = CreatePlugin(className)
+        worker.OfficeManager = New Word16Manager()
+        Dim opened = worker.OfficeManager.Open(Path.GetFullPath(document))
+        worker.InitializeStartup()
+        Console.WriteLine($"attached template: {opened.AttachedTemplate}")
+        Console.WriteLine($"main document type: {opened.MailMerge.MainDocumentType}")
+        Console.WriteLine($"data source: {opened.MailMerge.DataSource.Name}")
+        Console.WriteLine($"active record: {opened.MailMerge.DataSource.ActiveRecord}")
+        worker.RollbackStartup()
+        Return 0
+    End Function
 
 End Module

@@ -1,4 +1,5 @@
 Imports DocumentFormat.OpenXml.Packaging
+Imports OpenMcdf
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -15,6 +16,46 @@ Friend Module Docs
             If settings IsNot Nothing Then main.AddNewPart(Of DocumentSettingsPart)().Settings = settings
         End Using
         Return path
+    End Function
+
+    ''' <summary>VBA プロジェクト（1 つのモジュール）を持つ .docm を保存し、そのパスを返します。</summary>
+    Public Function SaveMacroDocument(body As Body, moduleSource As String) As String
+        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".docm")
+        Dim project As New MemoryStream()
+        Using root = RootStorage.Create(project, OpenMcdf.Version.V3, StorageModeFlags.LeaveOpen)
+            Dim vba = root.CreateStorage("VBA")
+            ' dir: コード ページ 932、モジュール NewMacros（ソースはストリームの先頭から）
+            Dim name = System.Text.Encoding.ASCII.GetBytes("NewMacros")
+            Dim dir As New List(Of Byte)
+            For Each record In {(&H3, BitConverter.GetBytes(CUShort(932))), (&H19, name), (&H1A, name), (&H31, BitConverter.GetBytes(0)), (&H2B, New Byte() {}), (&H10, New Byte() {})}
+                dir.AddRange(BitConverter.GetBytes(CUShort(record.Item1)).Concat(BitConverter.GetBytes(record.Item2.Length)).Concat(record.Item2))
+            Next
+            Dim compressedDir = Compress(dir.ToArray())
+            Dim source = Compress(System.Text.Encoding.GetEncoding(932).GetBytes("Attribute VB_Name = ""NewMacros""" & vbCrLf & moduleSource))
+            Using dirStream = vba.CreateStream("dir")
+                dirStream.Write(compressedDir, 0, compressedDir.Length)
+            End Using
+            Using sourceStream = vba.CreateStream("NewMacros")
+                sourceStream.Write(source, 0, source.Length)
+            End Using
+        End Using
+        project.Position = 0
+        Using doc = WordprocessingDocument.Create(path, WordprocessingDocumentType.MacroEnabledDocument)
+            Dim main = doc.AddMainDocumentPart()
+            main.Document = New Document(body)
+            main.AddNewPart(Of VbaProjectPart)().FeedData(project)
+        End Using
+        Return path
+    End Function
+
+    ''' <summary>[MS-OVBA] 2.4.1 の圧縮コンテナー（1 チャンク、リテラルだけ）</summary>
+    Private Function Compress(data As Byte()) As Byte()
+        Dim chunk As New List(Of Byte)
+        For i = 0 To data.Length - 1 Step 8
+            chunk.Add(0)
+            chunk.AddRange(data.Skip(i).Take(8))
+        Next
+        Return {CByte(1)}.Concat(BitConverter.GetBytes(CUShort((chunk.Count - 1) Or &HB000))).Concat(chunk).ToArray()
     End Function
 
     Public Function Para(text As String, ParamArray properties As OpenXmlElement()) As Paragraph

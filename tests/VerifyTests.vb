@@ -44,7 +44,7 @@ Public Class VerifyTests
         Dim probe As New ProbeVerifier With {.InnerResult = False, .RealResult = True, .MistakeResult = False}
         Practice()
         Assert.Equal(1, probe.Verify(doc, doc))
-        Program.SetTestContent("Production")
+        Program.SetTestContent("Production", 0)
         Assert.Equal(0, probe.Verify(doc, doc))
         probe.NeedMistake = True
         Assert.Equal(1, probe.Verify(doc, doc))
