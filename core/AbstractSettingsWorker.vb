@@ -23,8 +23,7 @@ Public MustInherit Class AbstractSettingsWorker
     ''' <summary>スナップショットを捨て、そのモードのバックアップ フォルダーを空にします。</summary>
     Public Sub RemoveBackupSettings(mode As RestoreMode)
         RemoveBackupSettingsInner(mode)
-        Dim backup = If(mode = RestoreMode.Work, GetBackupWorkPath(), GetBackupPath())
-        backup.Delete(True)
+        GetBackupPathOf(mode).Delete(True)
     End Sub
 
     ''' <summary>問題の設定にします。</summary>
@@ -44,6 +43,11 @@ Public MustInherit Class AbstractSettingsWorker
     ''' <summary>作業中の設定のバックアップ フォルダー（あるものを返します）</summary>
     Protected Function GetBackupWorkPath() As DirectoryInfo
         Return GetLocalFolder("BackupWork")
+    End Function
+
+    ''' <summary>モードのバックアップ フォルダー</summary>
+    Protected Function GetBackupPathOf(mode As RestoreMode) As DirectoryInfo
+        Return If(mode = RestoreMode.Work, GetBackupWorkPath(), GetBackupPath())
     End Function
 
     Private Shared Function GetLocalFolder(name As String) As DirectoryInfo

@@ -55,8 +55,7 @@ Public MustInherit Class SettingsWorkerBase
     End Function
 
     Private Function GetBackupFolder(mode As RestoreMode) As DirectoryInfo
-        Dim root = If(mode = RestoreMode.Work, GetBackupWorkPath(), GetBackupPath())
-        Return New DirectoryInfo(Path.Combine(root.FullName, GetRoamingBuildingBlocksPath().Name))
+        Return New DirectoryInfo(Path.Combine(GetBackupPathOf(mode).FullName, GetRoamingBuildingBlocksPath().Name))
     End Function
 
     Private Shared Sub DeleteFiles(folder As DirectoryInfo, ignoreFileName As String)
