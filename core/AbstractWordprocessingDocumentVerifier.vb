@@ -123,7 +123,7 @@ Public MustInherit Class AbstractWordprocessingDocumentVerifier
     End Function
 
     Private Shared Function GetPart(document As WordprocessingDocument, relationshipId As String) As OpenXmlPart
-        Return document.Document.MainDocumentPart.Parts.FirstOrDefault(Function(p) p.RelationshipId = relationshipId).OpenXmlPart
+        Return document.Document.MainDocumentPart.Parts.FirstOrDefault(Function(p) p.RelationshipId = relationshipId)?.OpenXmlPart
     End Function
 
 End Class
