@@ -48,17 +48,16 @@ Public Module WordprocessingDocuments
         End Function
 
         ''' <summary>
-        ''' 文字列に合う段落をすべて返します。
+        ''' 文字列に合う段落をすべて文書順に返します（テキスト ボックスを持つ段落は、ボックス内の段落より先）。
+        ''' 段落の文字列は、段落そのものの表示文字列、アンカーされたテキスト ボックスを含めた表示文字列、
+        ''' withFieldCode のときは InnerText（フィールド コードや削除された文字列も含む）の 3 つで、どれかが合えば返します。
         ''' </summary>
         ''' <param name="partialMatch">True: 段落の文字列が text を含む。False: 全体が一致する。</param>
         ''' <param name="bodyLevelOnly">True: 本文直下の段落だけ。False: 表やテキスト ボックス内の段落も。</param>
-        ''' <param name="withFieldCode">段落の文字列にフィールド コードを含めるか</param>
+        ''' <param name="withFieldCode">段落の InnerText とも比べるか</param>
         Public Function GetParagraphs(text As String, partialMatch As Boolean, bodyLevelOnly As Boolean, withFieldCode As Boolean) As IEnumerable(Of Paragraph)
             Dim candidates = If(bodyLevelOnly, Body.Elements(Of Paragraph)(), Body.Descendants(Of Paragraph)())
-            Return candidates.Where(Function(p)
-                                        Dim paragraphText = GetParagraphText(p, withFieldCode)
-                                        Return If(partialMatch, paragraphText.Contains(text), paragraphText = text)
-                                    End Function)
+            Return candidates.Where(Function(p) IsMatch(p, text, partialMatch, withFieldCode))
         End Function
 
         ''' <summary>文字列に合う最初の段落を返します。ないときは Nothing。引数は <see cref="GetParagraphs(String, Boolean, Boolean, Boolean)"/> と同じです。</summary>
@@ -66,11 +65,20 @@ Public Module WordprocessingDocuments
             Return GetParagraphs(text, partialMatch, bodyLevelOnly, withFieldCode).FirstOrDefault()
         End Function
 
-        ''' <summary>段落そのものの文字列（中のテキスト ボックスの段落は含めない）</summary>
-        Private Shared Function GetParagraphText(paragraph As Paragraph, withFieldCode As Boolean) As String
-            Return String.Concat(paragraph.Descendants(Of TextType)().
-                Where(Function(t) (TypeOf t Is Text OrElse withFieldCode AndAlso TypeOf t Is FieldCode) AndAlso t.Ancestors(Of Paragraph)().First() Is paragraph).
-                Select(Function(t) t.Text))
+        Private Shared Function IsMatch(paragraph As Paragraph, text As String, partialMatch As Boolean, withFieldCode As Boolean) As Boolean
+            Return GetParagraphTexts(paragraph, withFieldCode).Any(Function(t) If(partialMatch, t.Contains(text), t = text))
+        End Function
+
+        ''' <summary>段落そのものの表示文字列、テキスト ボックス（mc:Fallback の同じ内容は除く）を含めた表示文字列、withFieldCode のときは InnerText</summary>
+        Private Shared Function GetParagraphTexts(paragraph As Paragraph, withFieldCode As Boolean) As IEnumerable(Of String)
+            Dim shown = paragraph.Descendants(Of Text)().
+                Select(Function(t) (t.Text, Within:=t.Ancestors().TakeWhile(Function(a) a IsNot paragraph).ToList())).
+                Where(Function(t) Not t.Within.OfType(Of AlternateContentFallback)().Any()).ToList()
+            Dim texts As New List(Of String) From {
+                String.Concat(shown.Where(Function(t) Not t.Within.OfType(Of Paragraph)().Any()).Select(Function(t) t.Text)),
+                String.Concat(shown.Select(Function(t) t.Text))}
+            If withFieldCode Then texts.Add(paragraph.InnerText)
+            Return texts
         End Function
 
         Public Function GetStyles() As IEnumerable(Of Style)
@@ -87,16 +95,21 @@ Public Module WordprocessingDocuments
             Return GetStyles().FirstOrDefault(Function(s) s.StyleId?.Value = name OrElse s.StyleName?.Val?.Value = name)
         End Function
 
-        ''' <summary>名前（wp:docPr の name）で図を探します。</summary>
+        ''' <summary>名前（wp:docPr の name、または pic:cNvPr の name、つまり挿入した画像ファイルの名前）で図を探します。</summary>
         Public Function GetDrawing(name As String) As Drawing
-            Return Body.Descendants(Of Drawing)().FirstOrDefault(Function(d) d.Descendants(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.DocProperties)().Any(Function(p) p.Name?.Value = name))
+            Return Body.Descendants(Of Drawing)().FirstOrDefault(Function(d) d.Descendants(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.DocProperties)().Any(Function(p) p.Name?.Value = name) OrElse
+                d.Descendants(Of DocumentFormat.OpenXml.Drawing.Pictures.NonVisualDrawingProperties)().Any(Function(p) p.Name?.Value = name))
         End Function
 
-        ''' <summary>文字列を含む段落の図、なければその前の段落の図を返します（図表番号から図を探す）。</summary>
+        ''' <summary>
+        ''' 図表番号の文字列から図を探します。文字列を持つ段落（テキスト ボックスを持つ段落が先）の図のうち、
+        ''' その文字列を入れたテキスト ボックスでない最初の図を、なければ前の段落の図を返します。
+        ''' </summary>
         Public Function GetDrawingByText(text As String) As Drawing
             Dim paragraph = GetParagraph(text, True, False, False)
             If paragraph Is Nothing Then Return Nothing
-            Return If(paragraph.Descendants(Of Drawing)().FirstOrDefault(), paragraph.PreviousSibling(Of Paragraph)()?.Descendants(Of Drawing)().FirstOrDefault())
+            Dim drawing = paragraph.Descendants(Of Drawing)().FirstOrDefault(Function(d) Not d.Descendants(Of Paragraph)().Any(Function(p) IsMatch(p, text, True, False)))
+            Return If(drawing, paragraph.PreviousSibling(Of Paragraph)()?.Descendants(Of Drawing)().FirstOrDefault())
         End Function
 
         ''' <summary>文書順のすべての表</summary>

@@ -1,5 +1,7 @@
 Imports DocumentFormat.OpenXml.Packaging
 Imports OpenMcdf
+Imports A = DocumentFormat.OpenXml.Drawing
+Imports DW = DocumentFormat.OpenXml.Drawing.Wordprocessing
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -60,6 +62,34 @@ Friend Module Docs
 
     Public Function Para(text As String, ParamArray properties As OpenXmlElement()) As Paragraph
         Return New Paragraph(New ParagraphProperties(properties), New Run(New Text(text)))
+    End Function
+
+    ''' <summary>Word の保存する複合フィールド（begin、instrText、separate、結果、end）のラン</summary>
+    Public Function FieldRuns(instruction As String, result As String) As Run()
+        Return {New Run(New FieldChar() With {.FieldCharType = FieldCharValues.Begin}), New Run(New FieldCode(instruction)),
+            New Run(New FieldChar() With {.FieldCharType = FieldCharValues.Separate}), New Run(New Text(result)),
+            New Run(New FieldChar() With {.FieldCharType = FieldCharValues.End})}
+    End Function
+
+    ''' <summary>Word の保存するテキスト ボックス：図形（wps）と、同じ段落を持つ VML の代替（mc:Fallback）</summary>
+    Public Function TextBoxRun(ParamArray paragraphs As Paragraph()) As Run
+        Dim shape As New DocumentFormat.OpenXml.Office2010.Word.DrawingShape.WordprocessingShape(
+            New DocumentFormat.OpenXml.Office2010.Word.DrawingShape.TextBoxInfo2(New TextBoxContent(paragraphs.Select(Function(p) p.CloneNode(True)))))
+        Return New Run(New AlternateContent(
+            New AlternateContentChoice(New Drawing(New DW.Anchor(New DW.DocProperties() With {.Id = 9UI, .Name = "テキスト ボックス 9"}, Graphic(shape)))) With {.Requires = "wps"},
+            New AlternateContentFallback(New Picture(New Vml.Shape(New Vml.TextBox(New TextBoxContent(paragraphs)))))))
+    End Function
+
+    ''' <summary>図のラン：wp:docPr に Word の付けた名前、pic:cNvPr に画像ファイルの名前</summary>
+    Public Function PictureRun(name As String, fileName As String, Optional floating As Boolean = False) As Run
+        Dim picture As New DocumentFormat.OpenXml.Drawing.Pictures.Picture(New DocumentFormat.OpenXml.Drawing.Pictures.NonVisualPictureProperties(
+            New DocumentFormat.OpenXml.Drawing.Pictures.NonVisualDrawingProperties() With {.Id = 0UI, .Name = fileName}))
+        Dim properties As New DW.DocProperties() With {.Id = 1UI, .Name = name}
+        Return New Run(New Drawing(If(floating, CType(New DW.Anchor(properties, Graphic(picture)), OpenXmlElement), New DW.Inline(properties, Graphic(picture)))))
+    End Function
+
+    Private Function Graphic(content As OpenXmlElement) As A.Graphic
+        Return New A.Graphic(New A.GraphicData(content))
     End Function
 
     ''' <summary>練習モードにします。</summary>
