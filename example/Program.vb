@@ -7,7 +7,7 @@ Public Module Program
 
     Private Const Usage As String = "usage: verify <VerifierClass> <work file> <answer file> [TestMode]" & vbLf &
         "       settings <SettingsWorkerClass> [user|work]" & vbLf &
-        "       startup <StartupWorkerClass> <projectId> <document> [TestMode]"
+        "       startup <StartupWorkerClass> <projectId> <document> [TestMode] [taskId]"
 
     Public Function Main(args As String()) As Integer
         Trace.Listeners.Add(New ConsoleTraceListener(True))
@@ -17,7 +17,7 @@ Public Module Program
             Case "settings"
                 If args.Length >= 2 Then Return Settings(args(1), args.ElementAtOrDefault(2), AddressOf Console.ReadLine)
             Case "startup"
-                If args.Length >= 4 Then Return Startup(args(1), CInt(args(2)), args(3), args.ElementAtOrDefault(4))
+                If args.Length >= 4 Then Return Startup(args(1), CInt(args(2)), args(3), args.ElementAtOrDefault(4), CInt(If(args.ElementAtOrDefault(5), "0")))
         End Select
         Console.Error.WriteLine(Usage)
         Return 64
@@ -29,11 +29,11 @@ Public Module Program
         Return Activator.CreateInstance(plugin.GetType("Zalrovan.Mos.Word2019Ex." & className, True))
     End Function
 
-    ''' <summary>プロジェクトの問題を実行中にします。練習モード以外は本番の内容です。</summary>
-    Public Function SetTestContent(modeName As String, projectId As Integer) As TaskRow
+    ''' <summary>プロジェクトの問題（練習モードでは taskId の問題）を実行中にします。練習モード以外は本番の内容です。</summary>
+    Public Function SetTestContent(modeName As String, projectId As Integer, Optional taskId As Integer = 0) As TaskRow
         Dim mode = If(modeName Is Nothing, TestMode.Practice, CType([Enum].Parse(GetType(TestMode), modeName, True), TestMode))
         Dim task As New TaskRow With {.ProjectRow = New ProjectRow With {.ProjectId = projectId}}
-        TestManager.Instance.CurrentTestContent = If(mode = TestMode.Practice, New PracticeTestContent With {.CurrentTask = task},
+        TestManager.Instance.CurrentTestContent = If(mode = TestMode.Practice, New PracticeTestContent With {.CurrentTask = task, .CurrentTaskId = taskId},
             New RealTestContent With {.TestMode = mode, .CurrentProjectId = projectId})
         Return task
     End Function
@@ -94,8 +94,8 @@ Public Module Program
     End Sub
 
     ''' <summary>文書を Word で開き、プロジェクトの準備をして Word の状態を表示し、準備を戻します。</summary>
-    Public Function Startup(className As String, projectId As Integer, document As String, modeName As String) As Integer
-        SetTestContent(modeName, projectId)
+    Public Function Startup(className As String, projectId As Integer, document As String, modeName As String, Optional taskId As Integer = 0) As Integer
+        SetTestContent(modeName, projectId, taskId)
         Dim worker As AbstractWordStartupWorker = CreatePlugin(className)
         worker.OfficeManager = New Word16Manager()
         Dim opened = worker.OfficeManager.Open(Path.GetFullPath(document))

@@ -79,7 +79,7 @@ Public Class WordTests
     Public Sub GradesMacroTaskInPracticeAndRealTest()
         Dim sized = Function(text As String) New Paragraph(New Run(New RunProperties(New FontSize With {.Val = "40"}), New Text(text)))
         Dim body = Function() New Body(sized("秋のクルーズ懇親会のご案内"), sized("日時"))
-        Dim macro = "Sub 他()" & vbCrLf & "End Sub" & vbCrLf & vbCrLf & "Sub 表題()" & vbCrLf & "'" & vbCrLf & "' 表題 Macro" & vbCrLf & "'" & vbCrLf & "'" & vbCrLf &
+        Dim macro = "Sub 他()" & vbCrLf & "End Sub" & vbCrLf & vbCrLf & "Sub 表題()" & vbCrLf & "Attribute 表題.VB_ProcData.VB_Invoke_Func = ""Project.NewMacros.表題""" & vbCrLf & "'" & vbCrLf & "' 表題 Macro" & vbCrLf & "'" & vbCrLf & "'" & vbCrLf &
             "    Selection.Font.Size = 20" & vbCrLf & "    Selection.Font.Name = ""HGP創英角ﾎﾟｯﾌﾟ体""" & vbCrLf & "End Sub" & vbCrLf
         Dim answer = Save(body())
         Dim work = SaveMacroDocument(body(), macro)

@@ -126,7 +126,7 @@ Namespace Global.Microsoft.Vbe.Interop
 
         Friend Sub New(source As String)
             _lines = source.Split({vbCrLf}, StringSplitOptions.None).
-                Where(Function(l) Not l.StartsWith("Attribute VB_")).ToArray()
+                Where(Function(l) Not l.StartsWith("Attribute ")).ToArray()
             If _lines.Length > 0 AndAlso _lines.Last() = "" Then _lines = _lines.Take(_lines.Length - 1).ToArray()
         End Sub
 
