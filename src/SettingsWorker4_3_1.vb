@@ -30,15 +30,7 @@ Public Class SettingsWorker4_3_1
     End Sub
 
     Protected Overrides Sub RemoveSettingsInner()
-        ' The value written for the task is read back into _userValues. This replaces any Normal
-        ' backup, so a later Normal restore writes this value.
         WordRegistry(Of Integer).VBAWarnings.SetValueToRegistry(2)
-        Dim keepEdit = WordRegistry(Of Integer).VBAWarnings.GetRegistoryInfo()
-        Dim value As New Values With {
-                .VBAWarnings = keepEdit.Value
-            }
-        _userValues = value
-
     End Sub
 
     Protected Overrides Sub RestoreSettingsInner(ByVal mode As AbstractSettingsWorker.RestoreMode)

@@ -35,16 +35,6 @@ Public Class SettingsWorker4_6_1
         ' During a task both values are set to 0.
         WordRegistry(Of Integer).AutosaveInterval.SetValueToRegistry(0)
         WordRegistry(Of Integer).KeepUnsavedChanges.SetValueToRegistry(0)
-        ' The read-back values replace _userValues, so a later Normal restore writes these values
-        ' rather than the earlier backup.
-        Dim autosaveInterval = WordRegistry(Of Integer).AutosaveInterval.GetRegistoryInfo()
-        Dim keepEdit = WordRegistry(Of Integer).KeepUnsavedChanges.GetRegistoryInfo()
-        Dim value As New Values With {
-                .AutosaveInterval = autosaveInterval.Value,
-                .KeepUnsavedChanges = keepEdit.Value
-            }
-        _userValues = value
-
     End Sub
 
     Protected Overrides Sub RestoreSettingsInner(ByVal mode As AbstractSettingsWorker.RestoreMode)

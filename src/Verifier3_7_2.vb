@@ -95,7 +95,7 @@ Public Class Verifier3_7_2
         ' DrawAspectの値を確認
         Dim oleEle As OleObject = targetObect.GetFirstChild(Of OleObject)()
         Dim oleEleAnswer As OleObject = answerEmbedded3.GetFirstChild(Of OleObject)()
-        If Not OleDrawAspectValues.Content.Equals(oleEleAnswer.DrawAspect.Value) Then
+        If Not OleDrawAspectValues.Content.Equals(oleEle.DrawAspect.Value) Then
             Return False
         End If
 

@@ -34,10 +34,10 @@ Public Class Verifier4_7_2
             Return False
         End If
 
-        ' GetRunTextIndex counts from -1, so a text missing from the runs gets the run count minus
-        ' one, the last position. The date field passes only when the run holding DATE is not
-        ' before the run holding 発行日.
-        If GetRunTextIndex(userRuns, TargetText2) < GetRunTextIndex(userRuns, TargetText1) Then
+        ' GetRunTextIndex counts from -1, so a text missing from the paragraph's runs gets the run
+        ' count minus one, the last position. The date field passes only when the run holding DATE
+        ' is not before the run holding 発行日.
+        If GetRunTextIndex(userDocParagraph.Descendants(Of Run)(), TargetText2) < GetRunTextIndex(userDocParagraph.Descendants(Of Run)(), TargetText1) Then
             Return False
         End If
 

@@ -84,8 +84,8 @@ Public Class Verifier5_5_1
         'IDいずれかの検索に失敗したときNG
         If prpEndID Is Nothing Then Return False
 
-        'IDが開示範囲と一致するとき
-        If prp.Id.Equals(prpEndID.Id) Then Return False
+        'IDが開始範囲と一致しないとき
+        If Not prp.Id.Equals(prpEndID.Id) Then Return False
 
 
         '全ての品質基準が合格なので結果Trueを返す

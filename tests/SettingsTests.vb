@@ -52,6 +52,16 @@ Public Class SettingsTests
         Assert.Equal(2, vbaWarnings.GetRegistoryInfo().Value)
     End Sub
 
+    ''' <summary>問題の値を書いても、利用者の値のバックアップはそのまま</summary>
+    <Fact>
+    Public Sub UserModeRestoresUserValuesAfterTask()
+        WordRegistry(Of Integer).AutosaveInterval.SetValueToRegistry(25)
+        WordRegistry(Of Integer).KeepUnsavedChanges.SetValueToRegistry(1)
+        Program.Settings("SettingsWorker4_6_1", "user", Sub() Assert.Equal(0, WordRegistry(Of Integer).AutosaveInterval.GetRegistoryInfo().Value))
+        Assert.Equal(25, WordRegistry(Of Integer).AutosaveInterval.GetRegistoryInfo().Value)
+        Assert.Equal(1, WordRegistry(Of Integer).KeepUnsavedChanges.GetRegistoryInfo().Value)
+    End Sub
+
     ''' <summary>SettingsWorker5 は Normal と書き、ビルディング ブロックのファイル名で例外を投げる</summary>
     <Fact>
     Public Sub WorkerWithoutBuildingBlockStillRestoresRegistry()

@@ -17,6 +17,32 @@ Public Class VerifyTests
         Assert.Equal(9, Program.Verify("Verifier3_4_1", answer, answer, Nothing))
     End Sub
 
+    <Fact>
+    Public Sub DateFieldFollowsLabel()
+        Dim issued = Function(format As String, labelFirst As Boolean)
+                         Dim field = FieldRuns($" DATE  \@ ""{format}""  \* MERGEFORMAT ", "2019年5月")
+                         Dim label = {New Run(New Text("発行日："))}
+                         Return Save(New Body(New Paragraph(If(labelFirst, label.Concat(field), field.Concat(label)))))
+                     End Function
+        Dim answer = issued("yyyy年M月", True)
+        Assert.Equal(0, Program.Verify("Verifier4_7_2", answer, answer, Nothing))
+        Assert.Equal(1, Program.Verify("Verifier4_7_2", issued("yyyy/MM/dd", True), answer, Nothing))
+        Assert.Equal(1, Program.Verify("Verifier4_7_2", issued("yyyy年M月", False), answer, Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub EditableRangeForEveryoneInReadOnlyDocument()
+        Dim protectedDoc = Function(edit As DocumentProtectionValues, endId As Integer) Save(New Body(
+            New Paragraph(New OpenXmlElement() {New PermStart() With {.Id = 7, .EditorGroup = RangePermissionEditingGroupValues.Everyone}, New Run(New Text("3年"))}.
+                Concat(FieldRuns(" MERGEFIELD クラス ", "«クラス»")).Concat({New Run(New Text("組"))})),
+            New Paragraph(New Run(New Text("出席される方の御名前")), New PermEnd() With {.Id = endId})),
+            settings:=New Settings(New DocumentProtection() With {.Edit = edit, .Enforcement = True}))
+        Dim answer = protectedDoc(DocumentProtectionValues.ReadOnly, 7)
+        Assert.Equal(0, Program.Verify("Verifier5_5_1", answer, answer, Nothing))
+        Assert.Equal(1, Program.Verify("Verifier5_5_1", protectedDoc(DocumentProtectionValues.Comments, 7), answer, Nothing))
+        Assert.Equal(1, Program.Verify("Verifier5_5_1", protectedDoc(DocumentProtectionValues.ReadOnly, 8), answer, Nothing))
+    End Sub
+
     ''' <summary>どの検証を呼んだかを記録する検証クラス</summary>
     Private Class ProbeVerifier
         Inherits AbstractWordprocessingDocumentVerifier
