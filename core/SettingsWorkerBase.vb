@@ -16,7 +16,7 @@ Public MustInherit Class SettingsWorkerBase
         Dim target = GetRoamingBuildingBlocksPath()
         If ignoreFileName Is Nothing OrElse Not target.Exists Then Return
         Try
-            FileSystem.CopyDirectory(target.FullName, GetBackupFolder(mode).FullName)
+            FileSystem.CopyDirectory(target.FullName, GetBackupFolder(mode).FullName, True)
         Catch ex As IOException
             LogUtility.WriteException(ex, TraceEventType.Error, "BackupDirectory")
         End Try

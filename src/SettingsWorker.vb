@@ -170,7 +170,7 @@ Public Class SettingsWorker2_4_4
         If Not target.Exists Then Return
 
         Try
-            My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupPath.FullName, target.Name))
+            My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupPath.FullName, target.Name), True)
         Catch exIO As IOException
             LogUtility.WriteException(exIO, TraceEventType.[Error], "BackupDirectory")
         End Try
@@ -196,7 +196,7 @@ Public Class SettingsWorker2_4_4
         If Not target.Exists Then Return
 
         Try
-            My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupWorkPath.FullName, target.Name))
+            My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupWorkPath.FullName, target.Name), True)
         Catch exIO As IOException
             LogUtility.WriteException(exIO, TraceEventType.[Error], "BackupWorkDirectory")
         End Try
@@ -313,7 +313,7 @@ Public Class SettingsWorker2_4_3
         If Not target.Exists Then Return
 
         Try
-            My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupPath.FullName, target.Name))
+            My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupPath.FullName, target.Name), True)
         Catch exIO As IOException
             LogUtility.WriteException(exIO, TraceEventType.[Error], "BackupDirectory")
         End Try
@@ -332,7 +332,7 @@ Public Class SettingsWorker2_4_3
         If Not target.Exists Then Return
 
         Try
-            My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupWorkPath.FullName, target.Name))
+            My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupWorkPath.FullName, target.Name), True)
         Catch exIO As IOException
             LogUtility.WriteException(exIO, TraceEventType.[Error], "BackupWorkDirectory")
         End Try

@@ -86,7 +86,7 @@ Public Class SettingsWorker1_5_2
         If Not target.Exists Then Return
 
         Try
-            My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupPath.FullName, target.Name))
+            My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupPath.FullName, target.Name), True)
         Catch exIO As IOException
             LogUtility.WriteException(exIO, TraceEventType.[Error], "BackupDirectory")
         End Try
@@ -105,7 +105,7 @@ Public Class SettingsWorker1_5_2
         If Not target.Exists Then Return
 
         Try
-            My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupWorkPath.FullName, target.Name))
+            My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupWorkPath.FullName, target.Name), True)
         Catch exIO As IOException
             LogUtility.WriteException(exIO, TraceEventType.[Error], "BackupWorkDirectory")
         End Try

@@ -133,7 +133,7 @@ Public Class SettingsWorker2_4_1
 			Try
 				' If this copy fails it is logged only, and the live files are still deleted
 				' below.
-				My.Computer.FileSystem.CopyDirectory(target.FullName, System.IO.Path.Combine(GetBackupPath.FullName, target.Name))
+				My.Computer.FileSystem.CopyDirectory(target.FullName, System.IO.Path.Combine(GetBackupPath.FullName, target.Name), True)
 			Catch ex As System.IO.IOException
 				LogUtility.WriteException(ex, TraceEventType.Error, "BackupDirectory")
 			End Try
@@ -160,7 +160,7 @@ Public Class SettingsWorker2_4_1
 	Private Sub BackupWorkDirectory(ByVal target As System.IO.DirectoryInfo, ByVal ignoreFileName As String)
 		If target.Exists Then
 			Try
-				My.Computer.FileSystem.CopyDirectory(target.FullName, System.IO.Path.Combine(GetBackupWorkPath.FullName, target.Name))
+				My.Computer.FileSystem.CopyDirectory(target.FullName, System.IO.Path.Combine(GetBackupWorkPath.FullName, target.Name), True)
 			Catch ex As System.IO.IOException
 				LogUtility.WriteException(ex, TraceEventType.Error, "BackupWorkDirectory")
 			End Try

@@ -141,10 +141,9 @@ Public Class SettingsWorker2_4_2
 	Private Sub BackupDirectory(ByVal target As System.IO.DirectoryInfo, ByVal ignoreFileName As String)
 		If target.Exists Then
 			Try
-				' CopyDirectory without overwrite throws IOException if the destination already
-				' holds a file of the same name. That is only logged, and the clearing below still
-				' runs.
-				My.Computer.FileSystem.CopyDirectory(target.FullName, System.IO.Path.Combine(GetBackupPath.FullName, target.Name))
+				' The copy overwrites a file of the same name from an earlier backup. A failure is
+				' only logged, and the clearing below still runs.
+				My.Computer.FileSystem.CopyDirectory(target.FullName, System.IO.Path.Combine(GetBackupPath.FullName, target.Name), True)
 			Catch ex As System.IO.IOException
 				LogUtility.WriteException(ex, TraceEventType.Error, "BackupDirectory")
 			End Try
@@ -171,7 +170,7 @@ Public Class SettingsWorker2_4_2
 	Private Sub BackupWorkDirectory(ByVal target As System.IO.DirectoryInfo, ByVal ignoreFileName As String)
 		If target.Exists Then
 			Try
-				My.Computer.FileSystem.CopyDirectory(target.FullName, System.IO.Path.Combine(GetBackupWorkPath.FullName, target.Name))
+				My.Computer.FileSystem.CopyDirectory(target.FullName, System.IO.Path.Combine(GetBackupWorkPath.FullName, target.Name), True)
 			Catch ex As System.IO.IOException
 				LogUtility.WriteException(ex, TraceEventType.Error, "BackupWorkDirectory")
 			End Try

@@ -78,10 +78,9 @@ Public Class SettingsWorker3_1_3
     Private Sub BackupDirectory(target As DirectoryInfo, ignoreFileName As String)
         If target.Exists Then
             Try
-                ' With no overwrite flag, CopyDirectory throws IOException if a file already
-                ' exists at the destination. That failure is only logged, and the deletions below
-                ' still run.
-                My.Computer.FileSystem.CopyDirectory(target.FullName, IO.Path.Combine(GetBackupPath.FullName, target.Name))
+                ' The copy overwrites the files of an earlier backup. A failure is only logged,
+                ' and the deletions below still run.
+                My.Computer.FileSystem.CopyDirectory(target.FullName, IO.Path.Combine(GetBackupPath.FullName, target.Name), True)
             Catch ex As IOException
                 LogUtility.WriteException(ex, TraceEventType.Error, "BackupDirectory")
             End Try
@@ -103,7 +102,7 @@ Public Class SettingsWorker3_1_3
     Private Sub BackupWorkDirectory(target As DirectoryInfo, ignoreFileName As String)
         If target.Exists Then
             Try
-                My.Computer.FileSystem.CopyDirectory(target.FullName, IO.Path.Combine(GetBackupWorkPath.FullName, target.Name))
+                My.Computer.FileSystem.CopyDirectory(target.FullName, IO.Path.Combine(GetBackupWorkPath.FullName, target.Name), True)
             Catch ex As IOException
                 LogUtility.WriteException(ex, TraceEventType.Error, "BackupWorkDirectory")
             End Try

@@ -111,9 +111,9 @@ Public Class SettingsWorker3_1_4
 	Private Sub BackupDirectory(ByVal target As System.IO.DirectoryInfo, ByVal ignoreFileName As String)
 		If target.Exists Then
 			Try
-				' An existing copy at the destination makes CopyDirectory throw IOException. That
-				' is logged, and the folder is still cleared below.
-				My.Computer.FileSystem.CopyDirectory(target.FullName, System.IO.Path.Combine(Me.GetBackupPath.FullName, target.Name))
+				' An existing copy at the destination is overwritten. A failed copy is logged, and
+				' the folder is still cleared below.
+				My.Computer.FileSystem.CopyDirectory(target.FullName, System.IO.Path.Combine(Me.GetBackupPath.FullName, target.Name), True)
 			Catch ex As System.IO.IOException
 				LogUtility.WriteException(ex, TraceEventType.Error, "BackupDirectory")
 			End Try
@@ -139,7 +139,7 @@ Public Class SettingsWorker3_1_4
 	Private Sub BackupWorkDirectory(ByVal target As System.IO.DirectoryInfo, ByVal ignoreFileName As String)
 		If target.Exists Then
 			Try
-				My.Computer.FileSystem.CopyDirectory(target.FullName, System.IO.Path.Combine(Me.GetBackupWorkPath.FullName, target.Name))
+				My.Computer.FileSystem.CopyDirectory(target.FullName, System.IO.Path.Combine(Me.GetBackupWorkPath.FullName, target.Name), True)
 			Catch ex As System.IO.IOException
 				LogUtility.WriteException(ex, TraceEventType.Error, "BackupWorkDirectory")
 			End Try

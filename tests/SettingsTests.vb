@@ -31,6 +31,18 @@ Public Class SettingsTests
         Assert.Equal({"Mine.dotx"}, BuildingBlockNames())
     End Sub
 
+    ''' <summary>前回のバックアップが残っていても、今のファイルをバックアップして戻す</summary>
+    <Fact>
+    Public Sub BackupOverAnEarlierBackupKeepsCurrentFiles()
+        For Each mode In {"user", "work"}
+            Dim earlier = Directory.CreateDirectory(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Zalrovan.Mos.Mos2019", If(mode = "user", "Backup", "BackupWork"), "16"))
+            File.WriteAllText(Path.Combine(earlier.FullName, "Mine.dotx"), "old")
+            SetBuildingBlocks("Mine.dotx")
+            Program.Settings("SettingsWorker2_4_4", mode, Sub() Assert.Empty(BuildingBlockNames()))
+            Assert.Equal("Mine.dotx", File.ReadAllText(Path.Combine(BuildingBlocks.FullName, "Mine.dotx")))
+        Next
+    End Sub
+
     <Fact>
     Public Sub ModesAreKeptApartAndNoBackupKeepsValue()
         Dim worker As New SettingsWorker2_7_1()
