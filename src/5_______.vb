@@ -41,10 +41,10 @@ Public Class Verifier5_3_1
         If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workDocDefaultsStyle.RunFonts.EastAsia, AnswerDocDefaultsStyle.RunFonts.EastAsia) Then Return False
         ' Theme colour, tint, explicit colour value and font size must each equal the answer's
         ' defaults.
-        If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeColorValues))(workDocDefaultsStyle.Color.ThemeColor, AnswerDocDefaultsStyle.Color.ThemeColor) Then Return False
-        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workDocDefaultsStyle.Color.ThemeTint, AnswerDocDefaultsStyle.Color.ThemeTint) Then Return False
-        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workDocDefaultsStyle.Color.Val, AnswerDocDefaultsStyle.Color.Val) Then Return False
-        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workDocDefaultsStyle.FontSize.Val, AnswerDocDefaultsStyle.FontSize.Val) Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeColorValues))(workDocDefaultsStyle.Color?.ThemeColor, AnswerDocDefaultsStyle.Color?.ThemeColor) Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workDocDefaultsStyle.Color?.ThemeTint, AnswerDocDefaultsStyle.Color?.ThemeTint) Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workDocDefaultsStyle.Color?.Val, AnswerDocDefaultsStyle.Color?.Val) Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workDocDefaultsStyle.FontSize?.Val, AnswerDocDefaultsStyle.FontSize?.Val) Then Return False
         ' Outline and italic must be absent from the work defaults, whatever the answer holds.
         If workDocDefaultsStyle.Outline IsNot Nothing Then Return False
         If workDocDefaultsStyle.Italic IsNot Nothing Then Return False
@@ -65,10 +65,10 @@ Public Class Verifier5_3_1
             ' Any default colour left in the template fails the check.
             If DocDefaultsStyle.Color IsNot Nothing Then Return False
             If DocDefaultsStyle.FontSize IsNot Nothing Then
-                If DocDefaultsStyle.FontSize.Val.Value.Equals(New Integer?(21)) Then Return False
+                If DocDefaultsStyle.FontSize.Val.Value.Equals("21") Then Return False
             End If
             If DocDefaultsStyle.FontSizeComplexScript IsNot Nothing Then
-                If DocDefaultsStyle.FontSizeComplexScript.Val.Value.Equals(New Integer?(22)) Then Return False
+                If DocDefaultsStyle.FontSizeComplexScript.Val.Value.Equals("22") Then Return False
             End If
         End Using
         ' Only styles that exist in the answer are checked. Extra styles in the work document are
@@ -141,10 +141,11 @@ Public Class Verifier5_3_2
         If NoListStyle.Rsid IsNot Nothing Then Return False
         Dim TitleStyle As Style = WorkDocument.GetStyleByName("Title")
         ' Title passes only when its bold element has an explicit val attribute.
-        If TitleStyle.StyleRunProperties.Bold.Val Is Nothing Then Return False
+        If TitleStyle?.StyleRunProperties?.Bold?.Val Is Nothing Then Return False
 
         'マクロ 空白行削除 の記録
-        Dim VbaSuppData As Office.Word.VbaSuppData = WorkDocument.Document.MainDocumentPart.VbaProjectPart.VbaDataPart.VbaSuppData
+        Dim VbaSuppData As Office.Word.VbaSuppData = WorkDocument.Document.MainDocumentPart.VbaProjectPart?.VbaDataPart?.VbaSuppData
+        If VbaSuppData Is Nothing Then Return False
         Dim VBAWarningsInfo As RegistoryInfo(Of Integer) = WordRegistry(Of Integer).VBAWarnings.GetRegistoryInfo()
         Dim mcdCount As Integer = 0
         Dim mc3CapFlg As Boolean = False

@@ -38,19 +38,19 @@ Public Class Verifier5_2_1
 
         'UnhideWhenUsed
         If _work.UnhideWhenUsed IsNot Nothing Then
-            ' UnhideWhenUsed must be absent and PrimaryStyle must carry no val, whatever the
+            ' UnhideWhenUsed must be absent and PrimaryStyle present with no val, whatever the
             ' answer has.
             Return False
         End If
 
         'PrimaryStyle
-        If _work.PrimaryStyle.Val IsNot Nothing Then
+        If _work.PrimaryStyle Is Nothing OrElse _work.PrimaryStyle.Val IsNot Nothing Then
             Return False
         End If
 
         'RunProperites部分
         '今回調査項目が少ないため、全体でチェック
-        If Not _work.StyleRunProperties.OuterXml.Equals(_answer.StyleRunProperties.OuterXml) Then
+        If Not _answer.StyleRunProperties.OuterXml.Equals(_work.StyleRunProperties?.OuterXml) Then
             ' Compared as serialized XML, so the same properties written in a different order
             ' fail.
             Return False

@@ -57,6 +57,7 @@ Public Class Verifier5_4_1
         Dim TargetParagraph As Paragraph = WorkDocument.GetParagraph(TargetText, True, False, True)
         If TargetParagraph Is Nothing Then Return False
         Dim Runs As IEnumerable(Of Run) = GetRuns(TargetParagraph)
+        If Runs Is Nothing Then Return False
         Dim MultiInstext As String = GetRunsText(Runs)
         ' Exact match, including the leading and trailing spaces of the field code.
         If Not MultiInstext.Equals(AnswerText) Then Return False

@@ -40,12 +40,12 @@ Public Class Verifier5_4_2
         Dim Paragraph As Paragraph = SdtContent.Elements(Of Paragraph)().FirstOrDefault()
         Dim Runs As IEnumerable(Of Run) = Paragraph.Descendants(Of Run)()
         ' Runs are matched by position, and any runs after the third are ignored.
-        If Not Runs(0).InnerText.Equals(AnswerTexts(0)) Then Return False
-        If Not Runs(1).InnerText.Equals(AnswerTexts(1)) Then Return False
+        If Not AnswerTexts(0).Equals(Runs(0)?.InnerText) Then Return False
+        If Not AnswerTexts(1).Equals(Runs(1)?.InnerText) Then Return False
         ' The line inside the control must be a break in a run, not a new paragraph.
         Dim TargetBreakElement As Break = Runs(1).Descendants(Of Break)().FirstOrDefault()
         If TargetBreakElement Is Nothing Then Return False
-        If Not Runs(2).InnerText.Equals(AnswerTexts(2)) Then Return False
+        If Not AnswerTexts(2).Equals(Runs(2)?.InnerText) Then Return False
         Return True
     End Function
 End Class

@@ -64,7 +64,7 @@ Public Class Verifier5_4_4
         Dim TargetVerticalPosition2 = TargetDrawing2.Descendants(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.VerticalPosition).FirstOrDefault
 
         'オフセット値の比較
-        If TargetVerticalPosition1.PositionOffset.InnerText.Equals(TargetVerticalPosition2.PositionOffset.InnerText) = False Then Return False
+        If TargetVerticalPosition2.PositionOffset.InnerText.Equals(TargetVerticalPosition1?.PositionOffset?.InnerText) = False Then Return False
 
 
         '全ての品質基準が合格なので結果Trueを返す

@@ -57,6 +57,7 @@ Public Class Verifier5_6_3
         If (headerParagraph.InnerText.Contains(answerText1)) = False Then
             'フィールドが含まれるか確認する
             Dim field = headerParagraph.Descendants(Of SimpleField).FirstOrDefault
+            If field Is Nothing Then Return False
             If (field.Instruction.InnerText.Contains(answerText1)) = False Then Return False
         End If
 
@@ -67,7 +68,7 @@ Public Class Verifier5_6_3
         '配置：左揃え
         '既定の配置がそのまま適用される
 
-        If headerParagraph.ParagraphProperties.Justification Is Nothing Then
+        If headerParagraph.ParagraphProperties?.Justification Is Nothing Then
         Else
             ' A missing jc means default left alignment and is accepted. An explicit jc must be
             ' Left.
@@ -93,6 +94,7 @@ Public Class Verifier5_6_3
         ' Only the runs strictly between the begin and end field characters are used, so the
         ' instruction and result runs must together spell answerText3.
         Dim runs = GetRuns(headerParagraph)
+        If runs Is Nothing Then Return False
         ' Do the runs that represent the fields have the right form?
         If GetRunsText(runs).Equals(answerText3) = False Then Return False
 
@@ -104,7 +106,7 @@ Public Class Verifier5_6_3
         '配置：左揃え
         '既定の配置がそのまま適用される
 
-        If headerParagraph.ParagraphProperties.Justification Is Nothing Then
+        If headerParagraph.ParagraphProperties?.Justification Is Nothing Then
         Else
             If headerParagraph.ParagraphProperties.Justification.Val.Value.Equals(JustificationValues.Left) = False Then Return False
         End If

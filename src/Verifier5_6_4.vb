@@ -122,7 +122,8 @@ Public Class Verifier5_6_4
     Private Function IsSameMacro(ByVal LastStatus As Word15Status, MacroName As String, AnswerMacroCode As List(Of String)) As Boolean
 
         Dim Macros As Dictionary(Of String, String) = LastStatus.MacroNamesAndBody
-        ' The dictionary indexer throws if no macro of this name was recorded.
+        ' A macro of another name, or none, fails.
+        If Not Macros.ContainsKey(MacroName) Then Return False
         Dim strs() As String = Split(Macros(MacroName), vbCrLf)
         If strs Is Nothing Then Return False
 

@@ -51,6 +51,7 @@ Public Class Verifier5_7_3
         For i As Integer = 0 To TargetTexts.Count - 1
             Dim targetP As DocumentFormat.OpenXml.Wordprocessing.Paragraph =
                 WorkDocument.GetParagraph(TargetTexts(i), True, False, True)
+            If targetP Is Nothing Then Return False
 
             Select Case i
                 Case 0
