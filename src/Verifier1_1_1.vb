@@ -140,6 +140,7 @@ Public Class Verifier1_1_1
     ''' </summary>
     Private Function IsSameMacro(LastStatus As Word15Status, MacroName As String, AnswerMacroCode As List(Of String)) As Boolean
         Dim dic As Dictionary(Of String, String) = LastStatus.MacroNamesAndBody
+        If Not dic.ContainsKey(MacroName) Then Return False
         ' The body is split on CR+LF only, so a body using bare LF stays one line and fails
         ' the count check.
         Dim strAry() As String = Split(dic.Item(MacroName), vbNewLine, , CompareMethod.Binary)
@@ -193,8 +194,8 @@ Public Class Verifier1_1_1
             ' number of runs fails.
             For runIndex As Integer = 0 To answerDocRuns.Count - 1
 
-                Dim workDocRun As RunProperties = workDocRuns(runIndex).RunProperties
-                Dim answerDocRun As RunProperties = answerDocRuns(runIndex).RunProperties
+                Dim workDocRun As RunProperties = If(workDocRuns(runIndex).RunProperties, New RunProperties())
+                Dim answerDocRun As RunProperties = If(answerDocRuns(runIndex).RunProperties, New RunProperties())
 
                 ' 文字の体裁ありの場合
                 If workDocRun.RunFonts Is Nothing Xor answerDocRun.RunFonts Is Nothing Then

@@ -77,7 +77,7 @@ Public Class Verifier1_2_4
 
         ' The Enforcement and Formatting attributes must be present in both documents and must
         ' match.
-        If tDocProtection.Formatting.Value.Equals(aDocProtection.Formatting.Value) = False Then
+        If tDocProtection.Formatting Is Nothing OrElse tDocProtection.Formatting.Value.Equals(aDocProtection.Formatting.Value) = False Then
             '編集の種類が異なっていた
             Return False
         End If
@@ -122,10 +122,10 @@ Public Class Verifier1_2_4
         End If
 
         For i As Integer = 0 To aRuns.Count - 1
-            Dim tRunProperty = tRuns(i).RunProperties
-            Dim aRunProperty = aRuns(i).RunProperties
+            Dim tRunProperty = If(tRuns(i).RunProperties, New RunProperties())
+            Dim aRunProperty = If(aRuns(i).RunProperties, New RunProperties())
 
-            ' Every run in both paragraphs must have run properties. The size and the
+            ' A run without run properties has no size. The size and the
             ' complex-script size must both match the answer.
             If IsSameVal_OpenXmlLeafElement(tRunProperty.GetFirstChild(Of FontSize), aRunProperty.GetFirstChild(Of FontSize)) = False Then
                 Return False

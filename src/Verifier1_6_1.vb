@@ -19,8 +19,7 @@ Public Class Verifier1_6_1
     Private Const TargetStyle As String = "Normal"
 
     ''' <summary>
-    ''' Each paragraph found by these texts must start with run properties that carry no
-    ''' character style.
+    ''' The first run of each paragraph found by these texts must carry no character style.
     ''' </summary>
     Private Shared ReadOnly TargetTexts As List(Of String) = New List(Of String) From
         {
@@ -67,12 +66,11 @@ Public Class Verifier1_6_1
             If paragraph Is Nothing Then
                 Return False
             End If
-            ' Only the paragraph's first child is inspected; when that child is the paragraph
-            ' properties element rather than a run, no RunProperties is found and the check
-            ' fails.
-            Dim runProperty = paragraph.FirstChild.GetFirstChild(Of RunProperties)()
+            ' Only the paragraph's first run is inspected; a run without run properties carries
+            ' no character style.
+            Dim runProperty = paragraph.GetFirstChild(Of Run)()?.RunProperties
             If runProperty Is Nothing Then
-                Return False
+                Continue For
             End If
             ' Any run style means a character style sits on top of Normal, which fails.
             Dim runStyle = runProperty.RunStyle

@@ -61,7 +61,7 @@ Public Class Verifier1_6_2
                 Return False
             End If
         Else
-            If Not workParagraph.InnerText.Substring(0, 45).Equals(answerParagraph.InnerText.Substring(0, 45)) Then
+            If Not Left(workParagraph.InnerText, 45).Equals(Left(answerParagraph.InnerText, 45)) Then
                 Return False
             End If
         End If

@@ -55,7 +55,7 @@ Public Class Verifier1_7_2
         Dim runs As IEnumerable(Of Run) = workPasteParagraph.Descendants(Of Run)
         For Each r As Run In runs
             Dim runPr As RunProperties = r.RunProperties
-            If (runPr.Bold Is Nothing) Then
+            If (runPr?.Bold Is Nothing) Then
                 Return False
             End If
             If Not (runPr.FontSize Is Nothing) Then

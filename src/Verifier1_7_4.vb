@@ -18,14 +18,14 @@ Public Class Verifier1_7_4
         Dim headerRef = WorkDocument.Body.Descendants(Of SectionProperties)().LastOrDefault().Elements(Of HeaderReference)().FirstOrDefault()
         ' The header comes from the first header reference of the last section properties in the
         ' body, looked up by its relationship id.
-        Dim headerElement = GetHeader(WorkDocument, headerRef.Id.Value)
+        Dim headerElement = GetHeader(WorkDocument, headerRef?.Id.Value)
         ' Only the first block-level content control directly under the header is inspected.
-        Dim sdtBlocks = headerElement.Elements(Of SdtBlock)().FirstOrDefault()
-        Dim sdtProps = sdtBlocks.SdtProperties
-        Dim dropDownList = sdtProps.Elements(Of SdtContentDropDownList)().FirstOrDefault()
+        Dim sdtBlocks = headerElement?.Elements(Of SdtBlock)().FirstOrDefault()
+        Dim sdtProps = sdtBlocks?.SdtProperties
+        Dim dropDownList = sdtProps?.Elements(Of SdtContentDropDownList)().FirstOrDefault()
 
         ' Count() counts the list items here, so exactly three choices are required.
-        If dropDownList.Count() <> 3 Then Return False
+        If dropDownList Is Nothing OrElse dropDownList.Count() <> 3 Then Return False
 
         Dim i As Integer = 0
         For Each elementList As ListItem In dropDownList
@@ -35,7 +35,7 @@ Public Class Verifier1_7_4
             Select Case i
                 Case 0
                     ' 最初の項目の値が「アイテムを選択してください。」か確認する。
-                    If elementList.DisplayText IsNot Nothing Then Exit For
+                    If elementList.DisplayText IsNot Nothing Then Exit Select
                     ' The placeholder item is matched on its value only.
                     If CStr(elementList.Value) <> "アイテムを選択してください。" Then Return False
                 Case 1
