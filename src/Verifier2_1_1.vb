@@ -52,7 +52,7 @@ Public Class Verifier2_1_1
         Dim lang = targetRun.Descendants(Of Languages)().FirstOrDefault()
         If lang Is Nothing Then Return False
         ' The language must be exactly 「es-ES」, compared ordinally and case-sensitively.
-        If lang.Val.Value.Equals("es-ES") = False Then Return False
+        If "es-ES".Equals(lang.Val?.Value) = False Then Return False
         Return True
     End Function
 
@@ -61,7 +61,7 @@ Public Class Verifier2_1_1
         If targetRun Is Nothing Then Return False
         Dim lang = targetRun.Descendants(Of Languages)().FirstOrDefault()
         If lang Is Nothing Then Return False
-        If lang.Val.Value.Equals("es-ES") = False Then Return False
+        If "es-ES".Equals(lang.Val?.Value) = False Then Return False
         Return True
     End Function
 

@@ -46,8 +46,8 @@ Public Class Verifier2_2_1
 
         ' Both before (twips) and beforeLines (hundredths of a line) must equal the answer's. For
         ' example, before=240 is 12 pt and beforeLines=100 is one line.
-        If pw.Before.Value.Equals(pa.Before.Value) = False Then Return False
-        If pw.BeforeLines.Value.Equals(pa.BeforeLines.Value) = False Then Return False
+        If IsSameValue(pw.Before, pa.Before) = False Then Return False
+        If IsSameValue(pw.BeforeLines, pa.BeforeLines) = False Then Return False
         ' after and afterLines must be absent, not merely zero, so after="0" fails.
         If pw.After IsNot Nothing Then Return False
         If pw.AfterLines IsNot Nothing Then Return False

@@ -31,9 +31,10 @@ Public Class Verifier2_2_2
         ' throws if that ancestor is not a Paragraph. Its position among the body's direct
         ' children finds the caption.
         Dim TargetIndex = WorkDocument.Body.ChildElements.IndexOf(TargetPatagraph)
-        ' The caption is the body element right after the picture's paragraph. The cast throws
-        ' if that element is a table or anything other than a Paragraph.
-        Dim TargetNextPara = CType(WorkDocument.Body.ChildElements(TargetIndex + 1), Paragraph)
+        ' The caption is the body element right after the picture's paragraph. If that element
+        ' is a table or anything other than a Paragraph, there is no caption.
+        Dim TargetNextPara = TryCast(WorkDocument.Body.ChildElements(TargetIndex + 1), Paragraph)
+        If TargetNextPara Is Nothing Then Return False
         ' The same lookup in the answer document gives the caption whose field instruction is
         ' the expected one.
         Dim AnswerPatagraph = CType(AnswerDocument.GetDrawing(TargetDraw).Parent.Parent, Paragraph)

@@ -106,7 +106,7 @@ Public Class Verifier2_2_3
         If FieldRuns IsNot Nothing Then
 
             ' GetRuns returns Nothing when the paragraph has no begin or no end marker. In
-            ' that case this text check is skipped and the paragraph passes. The joined text
+            ' that case the paragraph holds no field and fails. The joined text
             ' is the instruction followed by the displayed result, e.g. " FILENAME   \*
             ' MERGEFORMAT " + "wx2-2-3". ".docx" is removed from it, so a result shown with
             ' the extension still matches.
@@ -114,6 +114,8 @@ Public Class Verifier2_2_3
             ' スペースまで区切っている(TITLEで文字列が入ってくるため）
             If Not RunsTexts.Replace(".docx", "").Equals(RunsText) Then Return False
 
+        Else
+            Return False
         End If
 
         Return True

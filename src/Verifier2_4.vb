@@ -39,6 +39,7 @@ Public Class Verifier2_4_1
         ' =================================================================================
         ' 段落内からすべてのRunを回収する
         Dim Runs As IEnumerable(Of Run) = GetRuns(Paragraph)
+        If Runs Is Nothing Then Return False
 
         ' =================================================================================
         ' Runのテキストを検証する
@@ -177,7 +178,7 @@ Public Class Verifier2_4_2
         If LRPageBreak Is Nothing Then Return False
 
         ' 同じパラグラフ内に「pageBreakBefore」が存在する場合は「不正解」
-        Dim PageBreakBefore = Paragraph.ParagraphProperties.PageBreakBefore
+        Dim PageBreakBefore = Paragraph.ParagraphProperties?.PageBreakBefore
         ' Starting the page through the paragraph's own pageBreakBefore setting fails, even
         ' though it also moves the paragraph to a new page.
         If PageBreakBefore IsNot Nothing Then Return False
@@ -187,7 +188,7 @@ Public Class Verifier2_4_2
         ' =================================================================================
         ' 文字列が含まれているパラグラフから「keepNext」を検索する
         ' 存在した場合は「不正解」
-        Dim KeepNext As KeepNext = Paragraph.ParagraphProperties.Descendants(Of KeepNext)().FirstOrDefault()
+        Dim KeepNext As KeepNext = Paragraph.ParagraphProperties?.Descendants(Of KeepNext)().FirstOrDefault()
         ' Presence alone fails, whatever its val. An element written with val false also
         ' fails.
         If KeepNext IsNot Nothing Then Return False
@@ -197,7 +198,7 @@ Public Class Verifier2_4_2
         ' =================================================================================
         ' 文字列が含まれているパラグラフから「keepLines」を検索する
         ' 存在した場合は「不正解」
-        Dim KeepLines As KeepLines = Paragraph.ParagraphProperties.Descendants(Of KeepLines)().FirstOrDefault()
+        Dim KeepLines As KeepLines = Paragraph.ParagraphProperties?.Descendants(Of KeepLines)().FirstOrDefault()
         ' As with keepNext, any keepLines element fails regardless of its val.
         If KeepLines IsNot Nothing Then Return False
 
@@ -206,7 +207,7 @@ Public Class Verifier2_4_2
         ' =================================================================================
         ' 文字列が含まれているパラグラフから「widowControl」を検索する
         ' 存在した場合は「不正解」
-        Dim WidowControl As WidowControl = Paragraph.ParagraphProperties.Descendants(Of WidowControl)().FirstOrDefault()
+        Dim WidowControl As WidowControl = Paragraph.ParagraphProperties?.Descendants(Of WidowControl)().FirstOrDefault()
         ' Only the paragraph's own properties are searched. A widowControl set in the style is
         ' not seen here.
         If WidowControl IsNot Nothing Then Return False
@@ -217,7 +218,7 @@ Public Class Verifier2_4_2
         ' =================================================================================
         ' 文字列が含まれているパラグラフから「suppressAutoHyphens」を検索する
         ' 存在した場合は「不正解」
-        Dim SuppressAutoHyphens As SuppressAutoHyphens = Paragraph.ParagraphProperties.Descendants(Of SuppressAutoHyphens)().FirstOrDefault()
+        Dim SuppressAutoHyphens As SuppressAutoHyphens = Paragraph.ParagraphProperties?.Descendants(Of SuppressAutoHyphens)().FirstOrDefault()
         ' Any suppressAutoHyphens element in the paragraph properties fails, whatever its val.
         If SuppressAutoHyphens IsNot Nothing Then Return False
 

@@ -15,7 +15,7 @@ Public Class Verifier2_5_1
         End If
 
         ' The edit restriction must be exactly trackedChanges; any other protection mode fails.
-        If Not WorkDocument.Settings.DocumentProtection.Edit.InnerText.Equals("trackedChanges") Then
+        If Not "trackedChanges".Equals(WorkDocument.Settings.DocumentProtection?.Edit?.InnerText) Then
             Return False
         End If
 

@@ -36,7 +36,7 @@ Public Class Verifier2_6_1
 
         ' The heading's next paragraph is passed in, and GetSakuinParagraphs skips one more. The
         ' first entry read is therefore two paragraphs after the heading.
-        Dim WorkSakuinStartPara As Paragraph = WorkDocument.GetParagraph(SakuinText, False, False, True).NextSibling(Of Paragraph)
+        Dim WorkSakuinStartPara As Paragraph = WorkDocument.GetParagraph(SakuinText, False, False, True)?.NextSibling(Of Paragraph)
         Dim AnsSakuinStartPara As Paragraph = AnswerDocument.GetParagraph(SakuinText, False, False, True).NextSibling(Of Paragraph)
         If WorkSakuinStartPara Is Nothing Then
             Return False

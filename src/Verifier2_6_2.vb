@@ -34,13 +34,13 @@ Public Class Verifier2_6_2
             Return False
         End If
 
-        If Not WorkStyle.PrimaryStyle.Val Is Nothing Then
+        If Not WorkStyle.PrimaryStyle?.Val Is Nothing Then
             Return False
         End If
 
         ' Run formatting is compared as raw XML, so a different attribute order or an extra
         ' element fails.
-        If Not WorkStyle.StyleRunProperties.OuterXml.Equals(AnsStyle.StyleRunProperties.OuterXml) Then
+        If Not AnsStyle.StyleRunProperties.OuterXml.Equals(WorkStyle.StyleRunProperties?.OuterXml) Then
             Return False
         End If
 

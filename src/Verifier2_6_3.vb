@@ -50,7 +50,7 @@ Public Class Verifier2_6_3
         Dim Macros As Dictionary(Of String, String) = LastStatus.MacroNamesAndBody
         ' The macro must be present under MacroName. A body ending in CRLF yields an extra empty
         ' last line, which changes the count.
-        Dim MacroCodes As String() = Split(Macros(MacroName), vbCrLf)
+        Dim MacroCodes As String() = If(Macros.ContainsKey(MacroName), Split(Macros(MacroName), vbCrLf), Nothing)
         If MacroCodes Is Nothing Then
             Return False
         End If

@@ -36,7 +36,7 @@ Public Class Verifier2_7_2
                 Return False
             End If
             ' Only a double underline passes. Single, thick or other underline styles fail.
-            If Not proper.Underline.Val.Value.Equals(UnderlineValues.Double) Then
+            If Not UnderlineValues.Double.Equals(proper.Underline?.Val?.Value) Then
                 Return False
             End If
         Next

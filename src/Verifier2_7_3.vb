@@ -110,7 +110,7 @@ Public Class Verifier2_7_3
         Dim macroNamesAndBody As Dictionary(Of String, String) = LastStatus.MacroNamesAndBody
         ' The body is split on CRLF only. Lines joined by a bare LF stay as one element and make
         ' the line count differ.
-        Dim ary = Split(macroNamesAndBody.Item(MacroName), vbCrLf)
+        Dim ary = If(macroNamesAndBody.ContainsKey(MacroName), Split(macroNamesAndBody.Item(MacroName), vbCrLf), Nothing)
 
         '空要素を省いた配列を取得する
         If ary Is Nothing Then
@@ -181,8 +181,8 @@ Public Class Verifier2_7_3
             For childNo As Integer = 0 To answerRuns.Count - 1 Step 1
                 ' For Bold and BoldComplexScript only presence is compared, not their values. An
                 ' explicit "off" element therefore counts the same as "on".
-                Dim workProper As RunProperties = workRuns.ElementAtOrDefault(childNo).RunProperties
-                Dim answerProper As RunProperties = answerRuns.ElementAtOrDefault(childNo).RunProperties
+                Dim workProper As RunProperties = If(workRuns.ElementAtOrDefault(childNo).RunProperties, New RunProperties())
+                Dim answerProper As RunProperties = If(answerRuns.ElementAtOrDefault(childNo).RunProperties, New RunProperties())
                 'Bold要素の有無が異なっていたならばNG
                 If (workProper.Bold Is Nothing) Xor (answerProper.Bold Is Nothing) Then
                     Return False

@@ -15,11 +15,12 @@ Public Class Verifier2_7_4
     Private Const AnswerText As String = " CREATEDATE  \@ ""yyyy-M-d(aaa)""  \* MERGEFORMAT "
 
     Protected Overrides Function VerifyInner() As Boolean
-        ' The field is read from the header linked by the first header reference of the first
+        ' The field is read from the footer linked by the first footer reference of the first
         ' SectionProperties in the body.
-        Dim hRef As HeaderReference = WorkDocument.Body.Descendants(Of SectionProperties).FirstOrDefault.Elements(Of HeaderReference).FirstOrDefault
-        '文書の指定されたIDのヘッダーを取得
-        Dim header As Header = GetHeader(WorkDocument, hRef.Id.Value)
+        Dim hRef As FooterReference = WorkDocument.Body.Descendants(Of SectionProperties).FirstOrDefault.Elements(Of FooterReference).FirstOrDefault
+        If hRef Is Nothing Then Return False
+        '文書の指定されたIDのフッターを取得
+        Dim header As Footer = GetFooter(WorkDocument, hRef.Id.Value)
 
         Dim wordField As SimpleField = header.Elements(Of Paragraph).FirstOrDefault.Elements(Of SimpleField).FirstOrDefault
 

@@ -18,7 +18,7 @@ Public Class Verifier2_7_5
     Protected Overrides Function VerifyInner() As Boolean
         '3．索引の段落
         '「索引」の段落の直後の段落が自動作成される索引であればOK
-        Dim nthSakuinPara As Paragraph = WorkDocument.GetParagraph(SakuinText, False, False, True).NextSibling(Of Paragraph)
+        Dim nthSakuinPara As Paragraph = WorkDocument.GetParagraph(SakuinText, False, False, True)?.NextSibling(Of Paragraph)
         Dim nthAnswerSakuinPara As Paragraph = AnswerDocument.GetParagraph(SakuinText, False, False, True).NextSibling(Of Paragraph)
         '直後に段落があるか
         If nthSakuinPara Is Nothing Then
@@ -52,10 +52,10 @@ Public Class Verifier2_7_5
             '段落マーク書式、タブが異なっているならばNG
             Dim nthSakuinPara_ As Paragraph = startSakuinParas(i)
             Dim workParagraphProperties As ParagraphProperties = nthSakuinPara_.ParagraphProperties
-            Dim workMarkProper As ParagraphMarkRunProperties = workParagraphProperties.ParagraphMarkRunProperties
+            Dim workMarkProper As ParagraphMarkRunProperties = If(workParagraphProperties?.ParagraphMarkRunProperties, New ParagraphMarkRunProperties())
             Dim answerPara As Paragraph = answerSakuinParas(i)
             Dim answerParagraphProperties As ParagraphProperties = answerPara.ParagraphProperties
-            Dim answerMarkProper As ParagraphMarkRunProperties = answerParagraphProperties.ParagraphMarkRunProperties
+            Dim answerMarkProper As ParagraphMarkRunProperties = If(answerParagraphProperties?.ParagraphMarkRunProperties, New ParagraphMarkRunProperties())
             If Not IsSameVal_OpenXmlLeafElement(Of Bold)(workMarkProper.GetFirstChild(Of Bold), answerMarkProper.GetFirstChild(Of Bold)) Then
                 Return False
             End If
@@ -77,7 +77,7 @@ Public Class Verifier2_7_5
                 Return False
             End If
             ' Tabs are compared by alignment and leader only. Tab positions are not compared.
-            If Not IsSameTabs(workParagraphProperties.Tabs, answerParagraphProperties.Tabs) Then
+            If Not IsSameTabs(workParagraphProperties?.Tabs, answerParagraphProperties?.Tabs) Then
                 Return False
             End If
             '段落中のテキスト要素が異なっているならばNG
@@ -121,9 +121,12 @@ Public Class Verifier2_7_5
     End Function
 
     Private Function IsSameTabs(work As Tabs, answer As Tabs) As Boolean
-        ' Returns True only when both sides lack tabs.
+        ' Returns True when both sides lack tabs, and False when only one side does.
         If work Is Nothing And answer Is Nothing Then
             Return True
+        End If
+        If work Is Nothing Or answer Is Nothing Then
+            Return False
         End If
 
         Dim workTabs As IEnumerable(Of TabStop) = work.Elements(Of TabStop)
