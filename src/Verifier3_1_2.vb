@@ -17,8 +17,9 @@ Public Class Verifier3_1_2
         Dim Style_Work As Style = WorkDocument.GetStyleByName(StyleName)
         Dim Style_Answer As Style = AnswerDocument.GetStyleByName(StyleName)
 
-        Dim StyleRPr_Work As StyleRunProperties = Style_Work.StyleRunProperties
+        Dim StyleRPr_Work As StyleRunProperties = Style_Work?.StyleRunProperties
         Dim StyleRPr_Answer As StyleRunProperties = Style_Answer.StyleRunProperties
+        If StyleRPr_Work Is Nothing Then Return False
 
         '最後の要素が一致するか
         If Not (StyleRPr_Work.LastOrDefault.OuterXml.Equals(StyleRPr_Answer.LastOrDefault.OuterXml)) Then
@@ -26,7 +27,7 @@ Public Class Verifier3_1_2
         End If
 
         '太字の値が未設定であるか
-        If Not (StyleRPr_Work.Bold.Val Is Nothing) Then
+        If StyleRPr_Work.Bold Is Nothing OrElse Not (StyleRPr_Work.Bold.Val Is Nothing) Then
             Return False
         End If
 

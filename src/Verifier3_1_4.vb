@@ -37,6 +37,9 @@ Public Class Verifier3_1_4
         End If
 
         Dim Paragraphs As Paragraph = WorkDocument.GetParagraph(TargetText, True, False, True)
+        If Paragraphs Is Nothing Then
+            Return False
+        End If
 
         Dim RunssWork As IEnumerable(Of Run) = GetRuns(Paragraphs, TargetText)
 

@@ -45,6 +45,9 @@ Public Class Verifier3_2_2
             ' Only the first SdtRun directly under the paragraph is examined; a checkbox in a
             ' later control is not seen.
             Dim CCSDT As SdtRun = WorkDocument.GetParagraph(TargetString, True, False, True).GetFirstChild(Of SdtRun)
+            If CCSDT Is Nothing Then
+                Return False
+            End If
 
             'チェックボックスのプロパティが一つでないなら ×
             Dim SdtpCBList = CCSDT.GetFirstChild(Of SdtProperties).Elements(Of DocumentFormat.OpenXml.Office2010.Word.SdtContentCheckBox)

@@ -77,6 +77,7 @@ Public Class Verifier3_2_3
 		End If
 
            '実行を求められたマクロ名のマクロが存在すれば、そのBodyを取得。
+           If Not MacroNamesAndBody.ContainsKey(MacroName) Then Return False
            Dim MacroBodyText As String = MacroNamesAndBody(MacroName)
            ' The body is split on CRLF, and its line count must equal the answer's 12 lines
            ' exactly, including the blank-ish line and End Sub.

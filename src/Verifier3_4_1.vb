@@ -6,11 +6,11 @@ Public Class Verifier3_4_1
 
 	Private Const TargetText As String = "■酸味、青（緑）色の食材"
 	Protected Overrides Function VerifyInner() As Boolean
-		' The paragraph checked is the one right after the heading, and WidowControl must be
-		' the first child of its properties.
-		Dim elem As Paragraph = CType(WorkDocument.GetParagraph(TargetText, False, True, True).NextSibling(), Paragraph)
-           Dim paraWork = elem.ParagraphProperties
-		Dim widow As WidowControl = CType(paraWork.FirstOrDefault, WidowControl)
+		' The paragraph checked is the one right after the heading, and its properties must
+		' hold WidowControl.
+		Dim elem As Paragraph = CType(WorkDocument.GetParagraph(TargetText, False, True, True)?.NextSibling(), Paragraph)
+           Dim paraWork = elem?.ParagraphProperties
+		Dim widow As WidowControl = paraWork?.GetFirstChild(Of WidowControl)()
 
 		If widow Is Nothing Then Return False
 

@@ -71,6 +71,7 @@ Private Function IsSameMacro(LastStatus As Word16Manager.Word15Status, MacroName
 Dim MacroNamesAndBody As Dictionary(Of String, String) = LastStatus.MacroNamesAndBody
 
 '実行を求められたマクロ名のマクロが存在すれば、そのBodyを取得。
+If Not MacroNamesAndBody.ContainsKey(MacroName) Then Return False
 Dim MacroBodyText As String = MacroNamesAndBody(MacroName)
 ' The body must split on CRLF into exactly the 8 answer lines.
 Dim MacroArray As String() = Split(MacroBodyText, vbCrLf)

@@ -17,10 +17,12 @@ Public Class Verifier3_4_3
 		Dim SectionPropertiesWork As SectionProperties = WorkDocument.Body.Descendants(Of SectionProperties).LastOrDefault
 		' Reads the Default-type footer of the last section properties in the body.
 		Dim FooterReference As FooterReference = SectionPropertiesWork.Elements(Of FooterReference).FirstOrDefault(Function(hr) hr.Type.Value = HeaderFooterValues.Default)
+		If FooterReference Is Nothing Then Return False
 		Dim FooterWork As Footer = GetFooter(WorkDocument, FooterReference.Id.Value)
 
 		'【再現】フィールドコードは仕様に称し、FieldCharがSdtContentBlockに格納される
 		Dim ContentBlock As SdtContentBlock = FooterWork.FirstOrDefault.Elements(Of SdtContentBlock).FirstOrDefault
+		If ContentBlock Is Nothing Then Return False
 		Dim runs As IEnumerable(Of Run) = ContentBlock.Descendants(Of Run)()
 		' If no run contains MERGEFORMAT, the text is an empty string and the comparison
 		' fails.

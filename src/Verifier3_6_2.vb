@@ -45,7 +45,7 @@ Public Class Verifier3_6_2
         End If
 
         'テキスト/背景 - 濃色1
-        If (Not Me.IsSameVal_OpenXmlSimpleType(workThemeElements.ColorScheme.Dark1Color.RgbColorModelHex.Val, answerThemeElements.ColorScheme.Dark1Color.RgbColorModelHex.Val, Nothing)) Then
+        If (Not Me.IsSameVal_OpenXmlSimpleType(workThemeElements.ColorScheme.Dark1Color.RgbColorModelHex?.Val, answerThemeElements.ColorScheme.Dark1Color.RgbColorModelHex?.Val, Nothing)) Then
             ' Each slot below is compared only through its RGB hex value. A single mismatch fails
             ' the whole check.
             Return False
@@ -57,7 +57,7 @@ Public Class Verifier3_6_2
         End If
 
         'テキスト/背景 - 淡色1
-        If (Not Me.IsSameVal_OpenXmlSimpleType(workThemeElements.ColorScheme.Light1Color.RgbColorModelHex.Val, answerThemeElements.ColorScheme.Light1Color.RgbColorModelHex.Val, Nothing)) Then
+        If (Not Me.IsSameVal_OpenXmlSimpleType(workThemeElements.ColorScheme.Light1Color.RgbColorModelHex?.Val, answerThemeElements.ColorScheme.Light1Color.RgbColorModelHex?.Val, Nothing)) Then
             Return False
         End If
 

@@ -28,24 +28,24 @@ Public Class Verifier3_7_1
     Protected Overrides Function VerifyInner() As Boolean
 
         ' 対象段落に移動できること
-        Dim targetParagraph As Paragraph = MyBase.WorkDocument.GetParagraph(BeforeParagraphText, True, False, True).NextSibling(Of Paragraph)()
+        Dim targetParagraph As Paragraph = MyBase.WorkDocument.GetParagraph(BeforeParagraphText, True, False, True)?.NextSibling(Of Paragraph)()
 
         ' 対象段落を検索し、そこから1つ下の段落（貼り付け元段落）
-        If Not targetParagraph.InnerText.Equals(TargetParagraphText) Then Return False
+        If targetParagraph Is Nothing OrElse Not targetParagraph.InnerText.Equals(TargetParagraphText) Then Return False
 
         ' 貼り付け先段落が存在すること
         Dim beforeParagraph As Paragraph = MyBase.WorkDocument.GetParagraph(TargetPasteBeforeParagraphText, False, False, True)
 
         '貼り付け対象先段落を検索
-        Dim targetPasteParagraph As Paragraph = beforeParagraph.NextSibling(Of Paragraph)()
+        Dim targetPasteParagraph As Paragraph = beforeParagraph?.NextSibling(Of Paragraph)()
 
         ' 検索した段落が貼り付け対象段落と同一なら
-        If Not targetPasteParagraph.InnerText.Equals(TargePasteText) Then Return False
+        If targetPasteParagraph Is Nothing OrElse Not targetPasteParagraph.InnerText.Equals(TargePasteText) Then Return False
 
         ' 段落の書式が同じであること
         If Not Me.IsSameVal_OpenXmlSimpleType(Of StringValue)(
-            beforeParagraph.ParagraphProperties.ParagraphStyleId.Val,
-            targetPasteParagraph.ParagraphProperties.ParagraphStyleId.Val,
+            beforeParagraph.ParagraphProperties?.ParagraphStyleId?.Val,
+            targetPasteParagraph.ParagraphProperties?.ParagraphStyleId?.Val,
             Nothing) Then
 
             ' The pasted paragraph must carry the same style ID as the paragraph above it.
@@ -60,11 +60,11 @@ Public Class Verifier3_7_1
         For Each run In targetPasteRuns
             Dim runProp As RunProperties = run.RunProperties
 
-            If runProp.Bold Is Nothing Then
+            If runProp?.Bold Is Nothing Then
                 Return False
             Else
                 ' サイズは12で取り込まれているはず
-                If runProp.FontSize.Val.Value.Equals("24") = False Then
+                If runProp.FontSize Is Nothing OrElse runProp.FontSize.Val.Value.Equals("24") = False Then
                     Return False
                 End If
             End If
@@ -74,12 +74,10 @@ Public Class Verifier3_7_1
         Dim others As Paragraph = targetPasteParagraph.NextSibling(Of Paragraph)()
 
         ' 段落が存在しており、かつ箇条書きが設定されていない
-        If others.InnerText.Contains(TargetPasteAfterParagraphText) = False Then
-            ' Numbering is only inspected when the next paragraph lacks the expected text. When
-            ' the text is present, numbering is not checked.
-            If others.ParagraphProperties.GetFirstChild(Of NumberingProperties)() IsNot Nothing Then
-                Return False
-            End If
+        If others.InnerText.Contains(TargetPasteAfterParagraphText) = False OrElse
+                others.ParagraphProperties?.GetFirstChild(Of NumberingProperties)() IsNot Nothing Then
+            ' The next paragraph must hold the expected text and carry no numbering.
+            Return False
         End If
 
         Return True

@@ -70,14 +70,14 @@ Public Class Verifier3_7_2
         If lockFieldEle Is Nothing Then Return False
 
         Dim lockFieldEle3 As LockedField = answerEmbedded3.Descendants(Of LockedField).LastOrDefault()
-        If lockFieldEle.Equals(lockFieldEle3) Then Return False
+        If Not lockFieldEle.Text.Equals(lockFieldEle3.Text) Then Return False
 
         ' FieldCodesの値を確認
         Dim drawAspectOleEle As FieldCodes = targetObect.Descendants(Of FieldCodes).LastOrDefault()
         If drawAspectOleEle Is Nothing Then Return False
 
         Dim drawAspectOleEle3 As FieldCodes = answerEmbedded3.Descendants(Of FieldCodes).LastOrDefault()
-        If drawAspectOleEle.Equals(drawAspectOleEle3) Then Return False
+        If Not drawAspectOleEle.Text.Equals(drawAspectOleEle3.Text) Then Return False
 
         ' 正答のFormulaとすべて一致
         Dim formulaEles As IEnumerable(Of DocumentFormat.OpenXml.Vml.Formula) = targetObect.Descendants(Of DocumentFormat.OpenXml.Vml.Formula)()

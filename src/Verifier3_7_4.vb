@@ -52,7 +52,7 @@ Public Class Verifier3_7_4
                 ' empty run text is contained in any string, so an empty run must carry the style
                 ' too.
                 If target.Contains(r.InnerText) Then
-                    If r.RunProperties.RunStyle Is Nothing Then Return False
+                    If r.RunProperties?.RunStyle Is Nothing Then Return False
                     If (CType(r.RunProperties.RunStyle, String253Type)).Val = TargetStyleId = False Then Return False
                 Else
                     ' 検索ボックスで検索した段落とインナーテキストと同じテキストを持っていない場合はRunStyleProperty無視

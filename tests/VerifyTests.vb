@@ -13,8 +13,9 @@ Public Class VerifyTests
         Assert.Equal(1, Program.Verify("Verifier1_7_5", Task1_7_5(False), answer, Nothing))
         Assert.Equal(2, Program.Verify("Verifier1_7_5", answer, "missing.docx", Nothing))
         Assert.Equal(3, Program.Verify("Verifier1_7_5", "missing.docx", answer, Nothing))
-        ' 見出しのない文書では検証が例外で終わる
-        Assert.Equal(9, Program.Verify("Verifier3_4_1", answer, answer, Nothing))
+        ' 見出しのない文書では不正解、テーマのない文書では検証が例外で終わる
+        Assert.Equal(1, Program.Verify("Verifier3_4_1", answer, answer, Nothing))
+        Assert.Equal(9, Program.Verify("Verifier3_6_2", answer, answer, Nothing))
     End Sub
 
     <Fact>
