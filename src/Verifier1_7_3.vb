@@ -72,7 +72,7 @@ Public Class Verifier1_7_3
         End If
 
         Dim answerLF = answerObject.Descendants(Of LockedField).LastOrDefault()
-        If workLF.Equals(answerLF) Then
+        If Not workLF.Text.Equals(answerLF.Text) Then
             Return False
         End If
 
@@ -83,7 +83,7 @@ Public Class Verifier1_7_3
         End If
 
         Dim answerFC = answerObject.Descendants(Of FieldCodes).LastOrDefault()
-        If workFC.Equals(answerFC) Then
+        If Not workFC.Text.Equals(answerFC.Text) Then
             Return False
         End If
         Dim workFormulas = workObject.Descendants(Of Formula)()

@@ -77,4 +77,21 @@ Public Class Verify1Tests
         Assert.Equal(1, Program.Verify("Verifier1_7_2", Save(New Body(Plain("銀塩一眼レフとデジタル一眼レフの違い"), Plain(pasted))), answer, Nothing))
     End Sub
 
+    ''' <summary>まとめの次の段落に、リンクした Excel のオブジェクト</summary>
+    Private Shared Function Task1_7_3(locked As String, codes As String) As String
+        Dim ole = "<w:object xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main"" xmlns:v=""urn:schemas-microsoft-com:vml"" xmlns:o=""urn:schemas-microsoft-com:office:office"">" &
+            "<v:shapetype id=""_x0000_t75""><v:formulas><v:f eqn=""if lineDrawn pixelLineWidth 0""/></v:formulas></v:shapetype><v:shape id=""_x0000_i1025"" type=""#_x0000_t75""/>" &
+            "<o:OLEObject Type=""Link"" ProgID=""Excel.Sheet.12"" ShapeID=""_x0000_i1025"" DrawAspect=""Content"" UpdateMode=""Always""><o:LinkType>EnhancedMetaFile</o:LinkType>" &
+            $"<o:LockedField>{locked}</o:LockedField><o:FieldCodes>{codes}</o:FieldCodes></o:OLEObject></w:object>"
+        Return Save(New Body(Para("まとめ"), New Paragraph(New Run(New EmbeddedObject(ole)))))
+    End Function
+
+    <Fact>
+    Public Sub LinkedObjectKeepsLinkSettings()
+        Dim answer = Task1_7_3("false", "\f 0")
+        Assert.Equal(0, Program.Verify("Verifier1_7_3", answer, answer, Nothing))
+        Assert.Equal(1, Program.Verify("Verifier1_7_3", Task1_7_3("true", "\f 0"), answer, Nothing))
+        Assert.Equal(1, Program.Verify("Verifier1_7_3", Task1_7_3("false", "\f 0 \r"), answer, Nothing))
+    End Sub
+
 End Class
