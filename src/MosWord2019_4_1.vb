@@ -44,7 +44,8 @@ Public Class Verifier4_1_2
 
             Dim tp As Paragraph = targetList(i)
             Dim tpp As ParagraphProperties = tp.ParagraphProperties
-            Dim tmrp As ParagraphMarkRunProperties = tpp.ParagraphMarkRunProperties
+            Dim tmrp As ParagraphMarkRunProperties = tpp?.ParagraphMarkRunProperties
+            If tmrp Is Nothing Then Return False
 
             Dim ap As Paragraph = answerList(i)
             Dim app As ParagraphProperties = ap.ParagraphProperties
@@ -127,7 +128,7 @@ Public Class Verifier4_1_2
 
         ' Tab stops are compared pairwise in document order. Only the alignment value and
         ' leader are checked, not the position.
-        If work Is Nothing AndAlso answer Is Nothing Then Return True
+        If work Is Nothing OrElse answer Is Nothing Then Return work Is answer
 
         Dim workTabStopList = work.Elements(Of TabStop)()
         Dim answerTabStopList = answer.Elements(Of TabStop)()
@@ -180,7 +181,8 @@ Public Class Verifier4_1_3
 
             Dim tp As Paragraph = targetList(i)
             Dim tpp As ParagraphProperties = tp.ParagraphProperties
-            Dim tmrp As ParagraphMarkRunProperties = tpp.ParagraphMarkRunProperties
+            Dim tmrp As ParagraphMarkRunProperties = tpp?.ParagraphMarkRunProperties
+            If tmrp Is Nothing Then Return False
 
             Dim ap As Paragraph = answerList(i)
             Dim app As ParagraphProperties = ap.ParagraphProperties
@@ -235,7 +237,7 @@ Public Class Verifier4_1_3
     ''' <returns>TABプロパティが等しい場合はTrueを返す</returns>
     Private Function IsSameTabs(ByVal work As Tabs, ByVal answer As Tabs) As Boolean
 
-        If work Is Nothing AndAlso answer Is Nothing Then Return True
+        If work Is Nothing OrElse answer Is Nothing Then Return work Is answer
 
         Dim workTabStopList = work.Elements(Of TabStop)()
         Dim answerTabStopList = answer.Elements(Of TabStop)()
@@ -281,7 +283,7 @@ Public Class Verifier4_1_4
         If workLanguage Is Nothing Then Return False
 
         ' 回答ファイル側は"tr-TR"という文字列値なので、マニュアルで比較
-        If Not workLanguage.Val.Value.Equals("tr-TR") Then Return False
+        If Not "tr-TR".Equals(workLanguage.Val?.Value) Then Return False
 
         Return True
     End Function

@@ -27,7 +27,13 @@ Public Class Verifier4_7_2
         Dim userDocParagraph = Me.WorkDocument.GetParagraph(TargetText1, True, False, True)
         Dim correctDocParagraph = Me.AnswerDocument.GetParagraph(TargetText1, True, False, True)
 
+        If userDocParagraph Is Nothing Then
+            Return False
+        End If
         Dim userRuns = GetRuns(userDocParagraph)
+        If userRuns Is Nothing Then
+            Return False
+        End If
         Dim FieldCodeText = GetFieldCodeText(userRuns)
         '日付フィールドのテキストがあっているか
         If FieldCodeText.Equals(AnswerText1) = False And FieldCodeText.Equals(AnswerText2) = False Then
@@ -130,7 +136,7 @@ Public Class Verifier4_7_3
         If lineNumberType.Restart Is Nothing Then
             Return False
         End If
-        If lineNumberType.CountBy.Equals(1) = False And lineNumberType.Restart.Value.Equals(LineNumberRestartValues.Continuous) = False Then
+        If lineNumberType.CountBy.Value <> 1 Or lineNumberType.Restart.Value.Equals(LineNumberRestartValues.Continuous) = False Then
             Return False
         End If
 

@@ -71,10 +71,11 @@ Public Class Verifier4_2_1
         Next i
 
         ' Empty paragraphs have no text to search by, so they are matched by position among
-        ' body children; the answer body must hold a Paragraph at the same index.
+        ' body children; where the answer body holds no Paragraph at the same index, the check fails.
         For Each p In WorkDocument.Body.Elements(Of Paragraph).Where(Function(para) para.InnerText = "")
             Dim I = WorkDocument.Body.ChildElements.IndexOf(p)
-            Dim A = CType(AnswerDocument.Body.ChildElements(I), Paragraph)
+            Dim A = TryCast(AnswerDocument.Body.ChildElements.ElementAtOrDefault(I), Paragraph)
+            If A Is Nothing Then Return False
             If A.ParagraphProperties Is Nothing Then
                 If p.ParagraphProperties IsNot Nothing Then Return False
             Else
@@ -119,7 +120,8 @@ Public Class Verifier4_2_1
 
         For Each p In WorkDocument.Body.Elements(Of Paragraph).Where(Function(para) para.InnerText = "")
             Dim I = WorkDocument.Body.ChildElements.IndexOf(p)
-            Dim A = CType(AnswerDocument.Body.ChildElements(I), Paragraph)
+            Dim A = TryCast(AnswerDocument.Body.ChildElements.ElementAtOrDefault(I), Paragraph)
+            If A Is Nothing Then Return False
             If A.ParagraphProperties Is Nothing Then
                 If p.ParagraphProperties IsNot Nothing Then Return False
             Else

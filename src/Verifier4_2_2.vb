@@ -24,9 +24,10 @@ Public Class Verifier4_2_2
 		If WorkRuns Is Nothing Then Return False
 		Dim AnswerRuns As IEnumerable(Of Run) = AnswerParagraph.Descendants(Of Run)()
 		' Runs are paired by position and compared as raw property XML, so element order
-		' matters; the answer needs at least as many runs, and its extra runs are ignored.
+		' matters; a run without properties matches only one without (or with empty) properties. A
+		' work header with more runs than the answer's fails, and the answer's extra runs are ignored.
 		For i As Integer = 0 To WorkRuns.Count - 1
-			If WorkRuns(i).RunProperties.InnerXml.Equals(AnswerRuns(i).RunProperties.InnerXml) = False Then Return False
+			If i >= AnswerRuns.Count OrElse WorkRuns(i).RunProperties?.InnerXml <> AnswerRuns(i).RunProperties?.InnerXml Then Return False
 		Next i
 		Return True
 	End Function

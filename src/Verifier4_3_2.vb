@@ -123,11 +123,11 @@ Public Class Verifier4_3_2
         End If
         Dim contentParagraph = textBoxContent.GetFirstChild(Of Paragraph)()
         Dim textBoxParagraphProperties = contentParagraph.ParagraphProperties
-        Dim textBoxRunPParagraphMarkRunProperties = textBoxParagraphProperties.ParagraphMarkRunProperties
-        Dim textBoxRunPFontSize = textBoxRunPParagraphMarkRunProperties.GetFirstChild(Of FontSize)()
+        Dim textBoxRunPParagraphMarkRunProperties = textBoxParagraphProperties?.ParagraphMarkRunProperties
+        Dim textBoxRunPFontSize = textBoxRunPParagraphMarkRunProperties?.GetFirstChild(Of FontSize)()
         ' FontSize is in half-points, so "28" means 14 pt. It is read from the paragraph mark run
         ' properties of the first text box paragraph.
-        If textBoxRunPFontSize.Val <> "28" Then
+        If textBoxRunPFontSize?.Val <> "28" Then
             Return False
         End If
 

@@ -38,7 +38,7 @@ Public Class Verifier4_4_2
         ' paragraph borders with a bottom border.
         If answerStyleParagraphProperties.ParagraphBorders Is Nothing Then
             Return False
-        ElseIf Not answerStyleParagraphProperties.ParagraphBorders.BottomBorder.Size.ToString().Equals(workStyleParagraphProperties.ParagraphBorders.BottomBorder.Size.ToString()) Then
+        ElseIf Not answerStyleParagraphProperties.ParagraphBorders.BottomBorder.Size.ToString().Equals(workStyleParagraphProperties.ParagraphBorders?.BottomBorder?.Size?.ToString()) Then
             Return False
         End If
 

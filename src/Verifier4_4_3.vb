@@ -42,7 +42,7 @@ Public Class Verifier4_4_3
         End If
         '字下げ
         '左インデント
-        If Not IsSameVal_OpenXmlSimpleType(workStyle.StyleParagraphProperties.Indentation.Left, answerStyle.StyleParagraphProperties.Indentation.Left) Then
+        If Not IsSameVal_OpenXmlSimpleType(workStyle.StyleParagraphProperties?.Indentation?.Left, answerStyle.StyleParagraphProperties.Indentation.Left) Then
             Return False
         End If
         '左インデント文字数

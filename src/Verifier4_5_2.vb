@@ -74,7 +74,8 @@ Public Class Verifier4_5_2
             Dim wContentParagraphProperties As ParagraphProperties = wContentParagraph.ParagraphProperties
             ' Formatting is taken from the paragraph mark, not from the text runs. Each entry
             ' must therefore have paragraph properties with mark run properties.
-            Dim wMarkRPro As ParagraphMarkRunProperties = wContentParagraphProperties.ParagraphMarkRunProperties
+            Dim wMarkRPro As ParagraphMarkRunProperties = wContentParagraphProperties?.ParagraphMarkRunProperties
+            If wMarkRPro Is Nothing Then Return False
 
             Dim aContentParagraph As Paragraph = aContentParagraphs(wIdxMokuji)
             Dim aContentParagraphProperties As ParagraphProperties = aContentParagraph.ParagraphProperties
@@ -129,8 +130,8 @@ Public Class Verifier4_5_2
 
     ''' <summary>タブの設定が同じであればTrue</summary>
     Private Function IsSameTabs(ByVal work As Tabs, ByVal answer As Tabs) As Boolean
-        ' When both sides have no tabs, they count as equal.
-        If work Is Nothing AndAlso answer Is Nothing Then Return True
+        ' When both sides have no tabs, they count as equal; when only one side has none, they differ.
+        If work Is Nothing OrElse answer Is Nothing Then Return work Is answer
         Dim wTabStop As IEnumerable(Of TabStop) = work.Elements(Of TabStop)
         Dim aTabStop As IEnumerable(Of TabStop) = answer.Elements(Of TabStop)
         If wTabStop.Count <> aTabStop.Count Then Return False

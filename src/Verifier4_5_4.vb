@@ -52,7 +52,7 @@ Public Class Verifier4_5_4
         Dim Runs As IEnumerable(Of Run) = GetRuns(wPara)
 
         '位置で比較する
-        If GetRunTextIndex(Runs, RunsText) < GetRunTextIndex(Runs, TargetText) Then
+        If Runs Is Nothing OrElse GetRunTextIndex(Runs, RunsText) < GetRunTextIndex(Runs, TargetText) Then
             Return False
         End If
 

@@ -21,9 +21,9 @@ Public Class Verifier4_7_1
         End If
 
         Dim wSdt As SdtBlock = SdtPara.Descendants(Of SdtBlock).FirstOrDefault()
-        Dim wSdtPro As SdtProperties = wSdt.SdtProperties
+        Dim wSdtPro As SdtProperties = wSdt?.SdtProperties
 
-        Dim wLock As Lock = wSdtPro.Elements(Of Lock)().FirstOrDefault()
+        Dim wLock As Lock = wSdtPro?.Elements(Of Lock)().FirstOrDefault()
 
         If wLock Is Nothing Then
             Return False
