@@ -88,6 +88,15 @@ Friend Module Docs
         Return New Run(New Drawing(If(floating, CType(New DW.Anchor(properties, Graphic(picture)), OpenXmlElement), New DW.Inline(properties, Graphic(picture)))))
     End Function
 
+    ''' <summary>リンク貼り付けした Excel のオブジェクト（VML の図形と o:OLEObject）のラン</summary>
+    Public Function LinkedObjectRun(locked As String, codes As String) As Run
+        Dim ole = "<w:object xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main"" xmlns:v=""urn:schemas-microsoft-com:vml"" xmlns:o=""urn:schemas-microsoft-com:office:office"">" &
+            "<v:shapetype id=""_x0000_t75""><v:formulas><v:f eqn=""if lineDrawn pixelLineWidth 0""/></v:formulas></v:shapetype><v:shape id=""_x0000_i1025"" type=""#_x0000_t75""/>" &
+            "<o:OLEObject Type=""Link"" ProgID=""Excel.Sheet.12"" ShapeID=""_x0000_i1025"" DrawAspect=""Content"" UpdateMode=""Always""><o:LinkType>EnhancedMetaFile</o:LinkType>" &
+            $"<o:LockedField>{locked}</o:LockedField><o:FieldCodes>{codes}</o:FieldCodes></o:OLEObject></w:object>"
+        Return New Run(New EmbeddedObject(ole))
+    End Function
+
     Private Function Graphic(content As OpenXmlElement) As A.Graphic
         Return New A.Graphic(New A.GraphicData(content))
     End Function

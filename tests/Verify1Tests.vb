@@ -79,11 +79,7 @@ Public Class Verify1Tests
 
     ''' <summary>まとめの次の段落に、リンクした Excel のオブジェクト</summary>
     Private Shared Function Task1_7_3(locked As String, codes As String) As String
-        Dim ole = "<w:object xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main"" xmlns:v=""urn:schemas-microsoft-com:vml"" xmlns:o=""urn:schemas-microsoft-com:office:office"">" &
-            "<v:shapetype id=""_x0000_t75""><v:formulas><v:f eqn=""if lineDrawn pixelLineWidth 0""/></v:formulas></v:shapetype><v:shape id=""_x0000_i1025"" type=""#_x0000_t75""/>" &
-            "<o:OLEObject Type=""Link"" ProgID=""Excel.Sheet.12"" ShapeID=""_x0000_i1025"" DrawAspect=""Content"" UpdateMode=""Always""><o:LinkType>EnhancedMetaFile</o:LinkType>" &
-            $"<o:LockedField>{locked}</o:LockedField><o:FieldCodes>{codes}</o:FieldCodes></o:OLEObject></w:object>"
-        Return Save(New Body(Para("まとめ"), New Paragraph(New Run(New EmbeddedObject(ole)))))
+        Return Save(New Body(Para("まとめ"), New Paragraph(LinkedObjectRun(locked, codes))))
     End Function
 
     <Fact>
