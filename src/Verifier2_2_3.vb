@@ -106,7 +106,7 @@ Public Class Verifier2_2_3
         If FieldRuns IsNot Nothing Then
 
             ' GetRuns returns Nothing when the paragraph has no begin or no end marker. In
-            ' that case the paragraph holds no field and fails. The joined text
+            ' that case a simple field is read below, and a paragraph with no field fails. The joined text
             ' is the instruction followed by the displayed result, e.g. " FILENAME   \*
             ' MERGEFORMAT " + "wx2-2-3". ".docx" is removed from it, so a result shown with
             ' the extension still matches.
@@ -115,7 +115,10 @@ Public Class Verifier2_2_3
             If Not RunsTexts.Replace(".docx", "").Equals(RunsText) Then Return False
 
         Else
-            Return False
+            ' Word saves a field with a one-run result as a simple field. Its instruction followed by
+            ' its displayed text is compared in the same way.
+            Dim TargetField = TargetParagraph.Descendants(Of SimpleField)().FirstOrDefault()
+            If TargetField Is Nothing OrElse Not (TargetField.Instruction?.Value & TargetField.InnerText).Replace(".docx", "").Equals(RunsText) Then Return False
         End If
 
         Return True

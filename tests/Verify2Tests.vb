@@ -49,6 +49,11 @@ Public Class Verify2Tests
             New Paragraph({New Run(New Text("ファイル名："))}.Concat(FieldRuns(" FILENAME   \* MERGEFORMAT ", fileName)))))
         Dim answer = report(New Paragraph({New Run(New Text("テーマ："))}.Concat(FieldRuns(" TITLE   \* MERGEFORMAT ", "微生物光学実験"))), "wx2-2-3")
         Assert.Equal(1, Program.Verify("Verifier2_2_3", report(Para("テーマ：微生物光学実験"), "wx2-2_実験レポート_bp"), answer, Nothing))
+        ' Word saves a field with a one-run result as a simple field
+        Dim simple = Function(fileName As String) Save(New Body(
+            New Paragraph(New Run(New Text("テーマ：")), New SimpleField(New Run(New Text("微生物光学実験"))) With {.Instruction = " TITLE   \* MERGEFORMAT "}),
+            New Paragraph(New Run(New Text("ファイル名：")), New SimpleField(New Run(New Text(fileName))) With {.Instruction = " FILENAME   \* MERGEFORMAT "})))
+        Assert.Equal(0, Program.Verify("Verifier2_2_3", simple("wx2-2_実験レポート_bp.docx"), simple("wx2-2-3.docx"), Nothing))
     End Sub
 
     <Fact>
