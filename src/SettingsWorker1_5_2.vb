@@ -69,12 +69,10 @@ Public Class SettingsWorker1_5_2
     ''' For "16" this yields %AppData%\Microsoft\Document Building Blocks\1041\16.
     ''' </summary>
     Friend Shared Function GetRoamingBuildingBlocksPath(subFolder As String) As DirectoryInfo
-        Dim relativeFolderPath As String = String.Empty
-        relativeFolderPath = String.Format("Microsoft\Document Building Blocks\1041\{0}", subFolder)
+        Dim relativeFolderPath As String = String.Format("Microsoft\Document Building Blocks\1041\{0}", subFolder)
         If String.IsNullOrEmpty(relativeFolderPath) Then Return Nothing
         Dim dir As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
-        Dim buildingblocksdir As New DirectoryInfo(Path.Combine(dir.FullName, relativeFolderPath))
-        Return buildingblocksdir
+        Return New DirectoryInfo(Path.Combine(dir.FullName, relativeFolderPath))
     End Function
 
     ''' <summary>

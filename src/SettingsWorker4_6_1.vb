@@ -9,10 +9,10 @@ Public Class SettingsWorker4_6_1
 
     Protected Overrides Sub BackupSettingsInner(ByVal mode As AbstractSettingsWorker.RestoreMode)
         Dim autosaveInterval = WordRegistry(Of Integer).AutosaveInterval.GetRegistoryInfo()
-        Dim keepEdit = WordRegistry(Of Integer).KeepUnsavedChanges.GetRegistoryInfo()
+        Dim keepUnsavedChangesInfo = WordRegistry(Of Integer).KeepUnsavedChanges.GetRegistoryInfo()
         Dim value As New Values With {
                 .AutosaveInterval = autosaveInterval.Value,
-                .KeepUnsavedChanges = keepEdit.Value
+                .KeepUnsavedChanges = keepUnsavedChangesInfo.Value
             }
         Select Case mode
             Case RestoreMode.Normal

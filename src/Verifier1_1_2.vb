@@ -23,8 +23,8 @@ Public Class Verifier1_1_2
             If para IsNot Nothing Then
                 ' Counts runs holding exactly one TabChar. A run with two tabs, or a paragraph
                 ' with two such runs, does not trigger the failure.
-                Dim tabCount = para.Elements(Of Run).Where(Function(r) r.Elements(Of TabChar).Count = 1).Count
-                If tabCount = 1 Then
+                Dim singleTabRunCount = para.Elements(Of Run).Where(Function(r) r.Elements(Of TabChar).Count = 1).Count
+                If singleTabRunCount = 1 Then
                     tabIndex = i
                     Exit For
                 End If

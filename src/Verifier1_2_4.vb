@@ -1,5 +1,4 @@
 Imports DocumentFormat.OpenXml
-Imports DocumentFormat.OpenXml.Packaging
 Imports DocumentFormat.OpenXml.Wordprocessing
 Imports Zalrovan.Mos.Mos2019.Core
 
@@ -30,8 +29,8 @@ Public Class Verifier1_2_4
         Dim aDocProtection As DocumentProtection = AnswerDocument.Settings.DocumentProtection
 
         'latentStyles内のlockedタグの階層を条件として指定
-        Dim tStyles As Styles = CType(WorkDocument.StyleDefinitionsPart, StylesPart).Styles
-        Dim aStyles As Styles = CType(AnswerDocument.StyleDefinitionsPart, StylesPart).Styles
+        Dim tStyles As Styles = WorkDocument.StyleDefinitionsPart.Styles
+        Dim aStyles As Styles = AnswerDocument.StyleDefinitionsPart.Styles
 
         'styles.xml//w:latentStylesの子要素にある
         'w:lsdException/@w:nameの値と各要素の配置が一致していればOK
@@ -43,10 +42,10 @@ Public Class Verifier1_2_4
         For i As Integer = 0 To tLatentStyleExceptionInfo.Count - 1
             Dim tName As String = tLatentStyleExceptionInfo(i).Name
 
-            Dim targetLocked = aLatentStyleExceptionInfo.Where(Function(n) tName.Equals(n.Name)).FirstOrDefault()
+            Dim answerException = aLatentStyleExceptionInfo.Where(Function(n) tName.Equals(n.Name)).FirstOrDefault()
 
             ' Styles that have no exception entry in the answer are not checked.
-            If targetLocked Is Nothing Then
+            If answerException Is Nothing Then
                 '該当項目なし。チェック必須ではないためスキップ
                 Continue For
             End If

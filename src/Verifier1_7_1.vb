@@ -77,8 +77,7 @@ Public Class Verifier1_7_1
         End If
         Dim last As Integer = totalRuns.IndexOf(endRun)
 
-        Dim res = totalRuns.Where(Function(r) start < totalRuns.IndexOf(r) AndAlso totalRuns.IndexOf(r) < last)
-        Return res
+        Return totalRuns.Where(Function(r) start < totalRuns.IndexOf(r) AndAlso totalRuns.IndexOf(r) < last)
     End Function
 
     ''' <summary>

@@ -59,9 +59,9 @@ Public Class Verifier2_2_2
         ' キャプションのテキストを検証する
         ' =================================================================================
         ' 段落内の最後のランを取得
-        Dim CrPara = TargetNextPara.Descendants(Of Run)().LastOrDefault()
+        Dim LastRun = TargetNextPara.Descendants(Of Run)().LastOrDefault()
         ' 最後のランのテキストが回答テキストかを検証する
-        If Not CrPara.InnerText.Equals(AnswerText) Then Return False
+        If Not LastRun.InnerText.Equals(AnswerText) Then Return False
 
         ' Only the first simple field's instruction and the text of the last run are checked.
         ' Text before the last run is not compared.

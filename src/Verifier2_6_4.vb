@@ -46,21 +46,21 @@ Public Class Verifier2_6_4
 
             ' The first run under a ruby is the guide text, since it precedes the base. Its size
             ' is in half-points.
-            Dim WorkRunRr As Run = WorkRuby.Descendants(Of Run)().FirstOrDefault
-            Dim AnsRunRr As Run = AnsRuby.Descendants(Of Run)().FirstOrDefault
+            Dim WorkGuideRun As Run = WorkRuby.Descendants(Of Run)().FirstOrDefault
+            Dim AnsGuideRun As Run = AnsRuby.Descendants(Of Run)().FirstOrDefault
 
-            If Not IsSameVal_OpenXmlSimpleType(WorkRunRr.RunProperties.FontSize.Val, AnsRunRr.RunProperties.FontSize.Val, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(WorkGuideRun.RunProperties.FontSize.Val, AnsGuideRun.RunProperties.FontSize.Val, Nothing) Then
                 Return False
             End If
 
-            If Not WorkRunRr.InnerText.Equals(AnsRunRr.InnerText) Then
+            If Not WorkGuideRun.InnerText.Equals(AnsGuideRun.InnerText) Then
                 Return False
             End If
 
-            Dim WorkRuRb As RubyBase = WorkRuns(i).Descendants(Of RubyBase)().FirstOrDefault
-            Dim AnsRuRb As RubyBase = AnsRuns(i).Descendants(Of RubyBase)().FirstOrDefault
+            Dim WorkRubyBase As RubyBase = WorkRuns(i).Descendants(Of RubyBase)().FirstOrDefault
+            Dim AnsRubyBase As RubyBase = AnsRuns(i).Descendants(Of RubyBase)().FirstOrDefault
 
-            If Not WorkRuRb.InnerText.Equals(AnsRuRb.InnerText) Then
+            If Not WorkRubyBase.InnerText.Equals(AnsRubyBase.InnerText) Then
                 Return False
             End If
         Next

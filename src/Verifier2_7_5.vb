@@ -18,40 +18,40 @@ Public Class Verifier2_7_5
     Protected Overrides Function VerifyInner() As Boolean
         '3．索引の段落
         '「索引」の段落の直後の段落が自動作成される索引であればOK
-        Dim nthSakuinPara As Paragraph = WorkDocument.GetParagraph(SakuinText, False, False, True)?.NextSibling(Of Paragraph)
-        Dim nthAnswerSakuinPara As Paragraph = AnswerDocument.GetParagraph(SakuinText, False, False, True).NextSibling(Of Paragraph)
+        Dim workSakuinPara As Paragraph = WorkDocument.GetParagraph(SakuinText, False, False, True)?.NextSibling(Of Paragraph)
+        Dim answerSakuinPara As Paragraph = AnswerDocument.GetParagraph(SakuinText, False, False, True).NextSibling(Of Paragraph)
         '直後に段落があるか
-        If nthSakuinPara Is Nothing Then
+        If workSakuinPara Is Nothing Then
             Return False
         End If
 
         ' Field codes are joined in document order with PAGEREF codes dropped. The answer
         ' document's codes are joined the same way, and the two results must be equal.
-        Dim workInstrText As String = GetCombinedInstrText(nthSakuinPara)
-        Dim answerInstrText As String = GetCombinedInstrText(nthAnswerSakuinPara)
+        Dim workInstrText As String = GetCombinedInstrText(workSakuinPara)
+        Dim answerInstrText As String = GetCombinedInstrText(answerSakuinPara)
         '回答に想定されるフィールドコードと一致しないならNG
         If Not workInstrText.Equals(answerInstrText) Then
             Return False
         End If
 
         '索引項目用段落群
-        Dim startSakuinParas As IEnumerable(Of Paragraph) = GetSakuinParagraphs(nthSakuinPara)
+        Dim workSakuinParas As IEnumerable(Of Paragraph) = GetSakuinParagraphs(workSakuinPara)
         ' Both documents' entries are collected by the same rule, so the entries compared pair up
         ' by position.
-        Dim answerSakuinParas As IEnumerable(Of Paragraph) = GetSakuinParagraphs(nthAnswerSakuinPara)
+        Dim answerSakuinParas As IEnumerable(Of Paragraph) = GetSakuinParagraphs(answerSakuinPara)
         '作成された索引がないならば0件となるので、この場合NG
-        If startSakuinParas.Count = 0 Then
+        If workSakuinParas.Count = 0 Then
             Return False
         End If
         '段落の数が異なっているならば違う索引を指定しているのでNG
-        If Not startSakuinParas.Count = answerSakuinParas.Count Then
+        If Not workSakuinParas.Count = answerSakuinParas.Count Then
             Return False
         End If
 
-        For i As Integer = 0 To startSakuinParas.Count - 1
+        For i As Integer = 0 To workSakuinParas.Count - 1
             '段落マーク書式、タブが異なっているならばNG
-            Dim nthSakuinPara_ As Paragraph = startSakuinParas(i)
-            Dim workParagraphProperties As ParagraphProperties = nthSakuinPara_.ParagraphProperties
+            Dim workPara As Paragraph = workSakuinParas(i)
+            Dim workParagraphProperties As ParagraphProperties = workPara.ParagraphProperties
             Dim workMarkProper As ParagraphMarkRunProperties = If(workParagraphProperties?.ParagraphMarkRunProperties, New ParagraphMarkRunProperties())
             Dim answerPara As Paragraph = answerSakuinParas(i)
             Dim answerParagraphProperties As ParagraphProperties = answerPara.ParagraphProperties
@@ -81,7 +81,7 @@ Public Class Verifier2_7_5
                 Return False
             End If
             '段落中のテキスト要素が異なっているならばNG
-            If Not String.Equals(GetText(nthSakuinPara_), GetText(answerPara)) Then
+            If Not String.Equals(GetText(workPara), GetText(answerPara)) Then
                 Return False
             End If
         Next
@@ -106,15 +106,15 @@ Public Class Verifier2_7_5
     '「索引」段落の直後から「索引項目用」段落の取得
     Private Function GetSakuinParagraphs(startParagraph As Paragraph) As IEnumerable(Of Paragraph)
         Dim returnList As New List(Of Paragraph)
-        Dim nthPara As Paragraph = startParagraph
+        Dim para As Paragraph = startParagraph
         ' The paragraph passed in is not itself collected; collection starts at its next sibling.
         ' It stops at the first paragraph with no Text, or whose first FieldChar is a field end.
-        nthPara = nthPara.NextSibling(Of Paragraph)
+        para = para.NextSibling(Of Paragraph)
         '別の目次・索引が開始(Field()という値を取得可能な状態){(目次・索引)の場合}が見つかる、もしくは最後まで見ても{Field()}がない場合はnothingになるので、件数は合ってない
-        While Not (nthPara.Descendants(Of Text).FirstOrDefault Is Nothing OrElse
-                (nthPara.Descendants(Of FieldChar).FirstOrDefault IsNot Nothing AndAlso nthPara.Descendants(Of FieldChar).FirstOrDefault.FieldCharType.Value = FieldCharValues.[End]))
-            returnList.Add(nthPara)
-            nthPara = nthPara.NextSibling(Of Paragraph)
+        While Not (para.Descendants(Of Text).FirstOrDefault Is Nothing OrElse
+                (para.Descendants(Of FieldChar).FirstOrDefault IsNot Nothing AndAlso para.Descendants(Of FieldChar).FirstOrDefault.FieldCharType.Value = FieldCharValues.[End]))
+            returnList.Add(para)
+            para = para.NextSibling(Of Paragraph)
         End While
 
         Return returnList

@@ -92,7 +92,7 @@ Public Class Verifier3_2_3
            For index As Integer = 0 To AnswerMacroCode.Count - 1
 
 			'「'」から始まる行は、環境に依存して残ったりしないことが分かっている
-			If AnswerMacroCode(index).ToString.StartsWith("'") Then
+			If AnswerMacroCode(index).StartsWith("'") Then
 				Continue For
 			End If
 

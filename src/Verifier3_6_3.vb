@@ -34,13 +34,13 @@ Public Class Verifier3_6_3
         Dim targetIndex = Me.WorkDocument.Body.ChildElements.IndexOf(targetParagrtaph)
         ' The figure is expected in the element immediately after the caption. Anything other than
         ' a paragraph there fails.
-        Dim parentNextPara As Paragraph = TryCast(Me.WorkDocument.Body.ChildElements(targetIndex + 1), Paragraph)
-        If (parentNextPara Is Nothing) Then
+        Dim nextParagraph As Paragraph = TryCast(Me.WorkDocument.Body.ChildElements(targetIndex + 1), Paragraph)
+        If (nextParagraph Is Nothing) Then
             Return False
         End If
 
         ' Only the paragraph's first child is examined, so the drawing must be in the first run.
-        Dim firstChild = parentNextPara.FirstOrDefault
+        Dim firstChild = nextParagraph.FirstOrDefault
         If (firstChild Is Nothing) Then
             '図表１が消されている場合
             Return False

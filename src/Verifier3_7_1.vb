@@ -19,12 +19,6 @@ Public Class Verifier3_7_1
     Private Const TargetPasteAfterParagraphText As String = "● 標準体重の計算 ＝＞ "
 
     ''' <inheritdoc />
-    Public Sub New()
-        MyBase.New()
-    End Sub
-
-
-    ''' <inheritdoc />
     Protected Overrides Function VerifyInner() As Boolean
 
         ' 対象段落に移動できること
@@ -71,11 +65,11 @@ Public Class Verifier3_7_1
         Next
 
         ' 貼り付けた段落の1つ下の段落に文章があるはず
-        Dim others As Paragraph = targetPasteParagraph.NextSibling(Of Paragraph)()
+        Dim nextParagraph As Paragraph = targetPasteParagraph.NextSibling(Of Paragraph)()
 
         ' 段落が存在しており、かつ箇条書きが設定されていない
-        If others.InnerText.Contains(TargetPasteAfterParagraphText) = False OrElse
-                others.ParagraphProperties?.GetFirstChild(Of NumberingProperties)() IsNot Nothing Then
+        If nextParagraph.InnerText.Contains(TargetPasteAfterParagraphText) = False OrElse
+                nextParagraph.ParagraphProperties?.GetFirstChild(Of NumberingProperties)() IsNot Nothing Then
             ' The next paragraph must hold the expected text and carry no numbering.
             Return False
         End If

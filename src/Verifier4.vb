@@ -76,8 +76,7 @@ Public Class Verifier4_7_2
 
         Dim indexEnd As Integer = allRuns.IndexOf(FieldCharTypeEndRun)
 
-        Dim ret As IEnumerable(Of Run) = allRuns.Where(Function(r) indexStart < allRuns.IndexOf(r) AndAlso allRuns.IndexOf(r) < indexEnd)
-        Return ret
+        Return allRuns.Where(Function(r) indexStart < allRuns.IndexOf(r) AndAlso allRuns.IndexOf(r) < indexEnd)
 
     End Function
 
@@ -232,7 +231,7 @@ Public Class Verifier4_7_4
         End If
 
         '段落の種類に違いがある場合は期待する値と異なる
-        If CBool(workStyle.StyleRunProperties Is Nothing) Xor CBool(answerStyle.StyleRunProperties Is Nothing) Then
+        If (workStyle.StyleRunProperties Is Nothing) Xor (answerStyle.StyleRunProperties Is Nothing) Then
             Return False
         End If
 
@@ -243,15 +242,15 @@ Public Class Verifier4_7_4
 
 
         ' I(斜体)
-        If CBool(workStyle.StyleRunProperties.Italic Is Nothing) Xor CBool(answerStyle.StyleRunProperties.Italic Is Nothing) Then
+        If (workStyle.StyleRunProperties.Italic Is Nothing) Xor (answerStyle.StyleRunProperties.Italic Is Nothing) Then
             Return False
         End If
         ' CS(複雑なスクリプトの斜体)
-        If CBool(workStyle.StyleRunProperties.ItalicComplexScript Is Nothing) Xor CBool(answerStyle.StyleRunProperties.ItalicComplexScript Is Nothing) Then
+        If (workStyle.StyleRunProperties.ItalicComplexScript Is Nothing) Xor (answerStyle.StyleRunProperties.ItalicComplexScript Is Nothing) Then
             Return False
         End If
         ' 色設定
-        If CBool(workStyle.StyleRunProperties.Color Is Nothing) Xor CBool(answerStyle.StyleRunProperties.Color Is Nothing) Then
+        If (workStyle.StyleRunProperties.Color Is Nothing) Xor (answerStyle.StyleRunProperties.Color Is Nothing) Then
             Return False
         End If
         If workStyle.StyleRunProperties.Color Is Nothing AndAlso answerStyle.StyleRunProperties.Color Is Nothing Then
@@ -299,9 +298,9 @@ Public Class Verifier5_1_1
 
         ' Runs are matched by position, so a learner's paragraph split into a different set of
         ' runs fails even when the guides are the same.
-        For rubyIndex = 0 To correctDocRuns.Count - 1
-            Dim userDocRuby = userDocRuns(rubyIndex).Descendants(Of Ruby).FirstOrDefault()
-            Dim correctDocRuby = correctDocRuns(rubyIndex).Descendants(Of Ruby).FirstOrDefault()
+        For runIndex = 0 To correctDocRuns.Count - 1
+            Dim userDocRuby = userDocRuns(runIndex).Descendants(Of Ruby).FirstOrDefault()
+            Dim correctDocRuby = correctDocRuns(runIndex).Descendants(Of Ruby).FirstOrDefault()
 
             If userDocRuby Is Nothing AndAlso correctDocRuby Is Nothing Then
                 Continue For
@@ -310,19 +309,19 @@ Public Class Verifier5_1_1
             End If
 
             ' ふりがなのフォントサイズ
-            Dim userDocRunBase = userDocRuby.Descendants(Of Run)().FirstOrDefault()
-            Dim correctDocRunBase = correctDocRuby.Descendants(Of Run)().FirstOrDefault()
+            Dim userDocGuideRun = userDocRuby.Descendants(Of Run)().FirstOrDefault()
+            Dim correctDocGuideRun = correctDocRuby.Descendants(Of Run)().FirstOrDefault()
 
-            If Not IsSameVal_OpenXmlSimpleType(userDocRunBase.RunProperties.FontSize.Val, correctDocRunBase.RunProperties.FontSize.Val, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(userDocGuideRun.RunProperties.FontSize.Val, correctDocGuideRun.RunProperties.FontSize.Val, Nothing) Then
                 Return False
             End If
 
-            If userDocRunBase.InnerText.Equals(correctDocRunBase.InnerText) = False Then
+            If userDocGuideRun.InnerText.Equals(correctDocGuideRun.InnerText) = False Then
                 Return False
             End If
 
-            Dim userDocRunFonts = userDocRunBase.RunProperties.RunFonts
-            Dim correctDocRunFonts = correctDocRunBase.RunProperties.RunFonts
+            Dim userDocRunFonts = userDocGuideRun.RunProperties.RunFonts
+            Dim correctDocRunFonts = correctDocGuideRun.RunProperties.RunFonts
 
             ' 東アジア言語
             If Not IsSameVal_OpenXmlSimpleType(userDocRunFonts.EastAsia, correctDocRunFonts.EastAsia, Nothing) Then
@@ -342,8 +341,8 @@ Public Class Verifier5_1_1
             End If
 
             ' 親文字
-            Dim userDocRubyBase = userDocRuns(rubyIndex).Descendants(Of RubyBase).FirstOrDefault()
-            Dim correcDocRubyBase = correctDocRuns(rubyIndex).Descendants(Of RubyBase).FirstOrDefault()
+            Dim userDocRubyBase = userDocRuns(runIndex).Descendants(Of RubyBase).FirstOrDefault()
+            Dim correcDocRubyBase = correctDocRuns(runIndex).Descendants(Of RubyBase).FirstOrDefault()
             If userDocRubyBase.InnerText.Equals(correcDocRubyBase.InnerText) = False Then
                 Return False
             End If
@@ -365,7 +364,7 @@ Public Class Verifier5_1_2
     Private Const BuildingBlocksFileName As String = "Mogi5_Building Blocks.dotx"
 
     Private Const DescriptionText As String = "作品タイトルとイメージイラスト"
-    Private Const InnerText As String = " 手軽に始めるガーデニング "
+    Private Const ExpectedBodyText As String = " 手軽に始めるガーデニング "
 
 
     Protected Overrides Function VerifyInner() As Boolean
@@ -377,37 +376,37 @@ Public Class Verifier5_1_2
 
         ' The building blocks template is opened read-only from the user's Documents folder.
         ' GetBuildingBlocksInfo builds a new FileInfo on each call.
-        Using wordprocessingDocument As WordprocessingDocument = WordprocessingDocument.Open(GetBuildingBlocksInfo().FullName, False)
+        Using doc As WordprocessingDocument = WordprocessingDocument.Open(GetBuildingBlocksInfo().FullName, False)
 
-            If wordprocessingDocument Is Nothing Then
+            If doc Is Nothing Then
                 Return False
             End If
-            If wordprocessingDocument.MainDocumentPart Is Nothing Then
+            If doc.MainDocumentPart Is Nothing Then
                 Return False
             End If
-            If wordprocessingDocument.MainDocumentPart.GlossaryDocumentPart Is Nothing Then
+            If doc.MainDocumentPart.GlossaryDocumentPart Is Nothing Then
                 Return False
             End If
-            If wordprocessingDocument.MainDocumentPart.GlossaryDocumentPart.RootElement Is Nothing Then
+            If doc.MainDocumentPart.GlossaryDocumentPart.RootElement Is Nothing Then
                 Return False
             End If
-            If wordprocessingDocument Is Nothing Then
+            If doc Is Nothing Then
                 Return False
             End If
-            If wordprocessingDocument.MainDocumentPart Is Nothing Then
+            If doc.MainDocumentPart Is Nothing Then
                 Return False
             End If
-            If wordprocessingDocument.MainDocumentPart.GlossaryDocumentPart Is Nothing Then
+            If doc.MainDocumentPart.GlossaryDocumentPart Is Nothing Then
                 Return False
             End If
-            If wordprocessingDocument.MainDocumentPart.GlossaryDocumentPart.RootElement Is Nothing Then
+            If doc.MainDocumentPart.GlossaryDocumentPart.RootElement Is Nothing Then
                 Return False
             End If
 
 
             ' The entry is found by its exact name, 記事タイトル. Its category, gallery, description and
             ' behavior are then read from that same entry.
-            Dim docPartName = wordprocessingDocument.MainDocumentPart.GlossaryDocumentPart.RootElement.Descendants(Of DocPartName).Where(Function(n) n.Val IsNot Nothing AndAlso n.Val.Value = "記事タイトル").FirstOrDefault()
+            Dim docPartName = doc.MainDocumentPart.GlossaryDocumentPart.RootElement.Descendants(Of DocPartName).Where(Function(n) n.Val IsNot Nothing AndAlso n.Val.Value = "記事タイトル").FirstOrDefault()
 
             If docPartName Is Nothing Then
                 Return False
@@ -456,10 +455,10 @@ Public Class Verifier5_1_2
             End If
 
             ' InnerText joins every text node in the entry body, so the leading and trailing
-            ' spaces in InnerText must be present too.
+            ' spaces in ExpectedBodyText must be present too.
             Dim bodyText = docPart.DocPartBody.InnerText
 
-            If Not bodyText.Equals(InnerText) Then
+            If Not bodyText.Equals(ExpectedBodyText) Then
                 Return False
             End If
 
@@ -515,23 +514,23 @@ Public Class Verifier5_1_3
 
     Protected Overrides Function VerifyInner() As Boolean
 
-        Dim userDocParagraph = Me.WorkDocument.GetParagraphs(TargetText, True, False, True)
+        Dim userDocParagraphs = Me.WorkDocument.GetParagraphs(TargetText, True, False, True)
 
-        If userDocParagraph Is Nothing Then
+        If userDocParagraphs Is Nothing Then
             Return False
         End If
 
-        For index = 0 To userDocParagraph.Count - 1
+        For index = 0 To userDocParagraphs.Count - 1
 
             ' Among the paragraphs that contain 肥料, only the second (index 1) must carry the index
             ' entry. Any other paragraph with the same field code fails. For three paragraphs, 0
             ' and 2 must not match and 1 must match.
             If index <> 1 Then
-                If AnswerText.Equals(GetFieldCodeText(userDocParagraph(index))) = True Then
+                If AnswerText.Equals(GetFieldCodeText(userDocParagraphs(index))) = True Then
                     Return False
                 End If
             Else
-                If AnswerText.Equals(GetFieldCodeText(userDocParagraph(index))) = False Then
+                If AnswerText.Equals(GetFieldCodeText(userDocParagraphs(index))) = False Then
                     Return False
                 End If
             End If

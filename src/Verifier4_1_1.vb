@@ -12,11 +12,6 @@ Public Class Verifier4_1_1
         }
 
     ''' <inheritdoc />
-    Public Sub New()
-        MyBase.New()
-    End Sub
-
-    ''' <inheritdoc />
     Protected Overrides Function VerifyInner() As Boolean
 
         ' マクロが2つ記録されているとのこと
@@ -30,13 +25,13 @@ Public Class Verifier4_1_1
         If Not MacroNames.Count.Equals(suppData.Mcds.Count) Then Return False
 
         '登録マクロが設定したマクロ名と同一であること
-        For Each i In suppData.Mcds
-            Dim ii As Mcd = CType(i, Mcd)
+        For Each element In suppData.Mcds
+            Dim macro As Mcd = CType(element, Mcd)
             ' Each recorded macro name must appear exactly once in the list, including the
             ' PROJECT.NEWMACROS prefix.
             If Not MacroNames.Where(
                    Function(m)
-                       Return m = ii.MacroName.Value
+                       Return m = macro.MacroName.Value
                    End Function).Count = 1 Then
                 Return False
             End If

@@ -22,11 +22,11 @@ Public Class Verifier5_4_2
     ''' </remarks>
     Protected Overrides Function VerifyInner() As Boolean
         ' Only the first block-level content control in the body is inspected.
-        Dim CheckBoxSDT As SdtBlock = WorkDocument.Body.Descendants(Of SdtBlock).FirstOrDefault()
-        If CheckBoxSDT Is Nothing Then Return False
-        Dim CheckBoxSDTProperties As SdtProperties = CheckBoxSDT.SdtProperties
-        If CheckBoxSDTProperties Is Nothing Then Return False
-        Dim SdtContentText As SdtContentText = CheckBoxSDTProperties.Elements(Of SdtContentText).FirstOrDefault()
+        Dim contentControl As SdtBlock = WorkDocument.Body.Descendants(Of SdtBlock).FirstOrDefault()
+        If contentControl Is Nothing Then Return False
+        Dim contentControlProperties As SdtProperties = contentControl.SdtProperties
+        If contentControlProperties Is Nothing Then Return False
+        Dim SdtContentText As SdtContentText = contentControlProperties.Elements(Of SdtContentText).FirstOrDefault()
         If SdtContentText Is Nothing Then
             Return False
         End If
@@ -35,7 +35,7 @@ Public Class Verifier5_4_2
             Return False
         End If
         If Not SdtContentText.MultiLine.Value Then Return False
-        Dim SdtContent As SdtContentBlock = CheckBoxSDT.Elements(Of SdtContentBlock).FirstOrDefault()
+        Dim SdtContent As SdtContentBlock = contentControl.Elements(Of SdtContentBlock).FirstOrDefault()
         If SdtContent Is Nothing Then Return False
         Dim Paragraph As Paragraph = SdtContent.Elements(Of Paragraph)().FirstOrDefault()
         Dim Runs As IEnumerable(Of Run) = Paragraph.Descendants(Of Run)()

@@ -30,17 +30,17 @@ Public Class Verifier5_6_2
         Dim targetParagraph = Me.WorkDocument.GetParagraph(TargetText, False, False, True)
 
         '<PageBreakBefore />     ID:null  Val:null　が設定されていること。[MS03-079]
-        Dim pb = targetParagraph.ParagraphProperties.PageBreakBefore
+        Dim pageBreakBeforeElement = targetParagraph.ParagraphProperties.PageBreakBefore
         'PageBreakBeforeがない場合、NG
-        If pb Is Nothing Then Return False      'PageBreakBefore　が設定されていない
+        If pageBreakBeforeElement Is Nothing Then Return False      'PageBreakBefore　が設定されていない
 
 
         'LastRenderedPageBreakがない場合、NG
-        Dim test As DocumentFormat.OpenXml.Wordprocessing.LastRenderedPageBreak = targetParagraph.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.LastRenderedPageBreak).FirstOrDefault
+        Dim renderedPageBreak As DocumentFormat.OpenXml.Wordprocessing.LastRenderedPageBreak = targetParagraph.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.LastRenderedPageBreak).FirstOrDefault
 
         ' Word writes lastRenderedPageBreak where a page began when it last laid out the file.
         ' This requires the heading to have started a page in that layout.
-        If test Is Nothing Then Return False      'LastRenderedPageBreak　が設定されていない
+        If renderedPageBreak Is Nothing Then Return False      'LastRenderedPageBreak　が設定されていない
 
 
 
@@ -48,18 +48,18 @@ Public Class Verifier5_6_2
         '条件2:（ワードと一緒に追加される要素群）を検証する
 
         'KeepNext・KeepLines・WidowControl・SuppressAutoHyphensが無ければOK
-        Dim pr1 As DocumentFormat.OpenXml.Wordprocessing.KeepNext = targetParagraph.ParagraphProperties.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.KeepNext).FirstOrDefault
+        Dim keepNextElement As DocumentFormat.OpenXml.Wordprocessing.KeepNext = targetParagraph.ParagraphProperties.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.KeepNext).FirstOrDefault
         ' Only presence is tested. An element with val false, such as widowControl w:val="0",
         ' still fails the check.
-        Dim pr2 As DocumentFormat.OpenXml.Wordprocessing.KeepLines = targetParagraph.ParagraphProperties.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.KeepLines).FirstOrDefault
-        Dim pr3 As WidowControl = targetParagraph.ParagraphProperties.Descendants(Of WidowControl).FirstOrDefault
-        Dim pr4 As SuppressAutoHyphens = targetParagraph.ParagraphProperties.Descendants(Of SuppressAutoHyphens).FirstOrDefault
+        Dim keepLinesElement As DocumentFormat.OpenXml.Wordprocessing.KeepLines = targetParagraph.ParagraphProperties.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.KeepLines).FirstOrDefault
+        Dim widowControlElement As WidowControl = targetParagraph.ParagraphProperties.Descendants(Of WidowControl).FirstOrDefault
+        Dim suppressAutoHyphensElement As SuppressAutoHyphens = targetParagraph.ParagraphProperties.Descendants(Of SuppressAutoHyphens).FirstOrDefault
 
         'いずれか１つでもあればNG
-        If pr1 Is Nothing = False Then Return False
-        If pr2 Is Nothing = False Then Return False
-        If pr3 Is Nothing = False Then Return False
-        If pr4 Is Nothing = False Then Return False
+        If keepNextElement IsNot Nothing Then Return False
+        If keepLinesElement IsNot Nothing Then Return False
+        If widowControlElement IsNot Nothing Then Return False
+        If suppressAutoHyphensElement IsNot Nothing Then Return False
 
 
         '全ての品質基準が合格なので結果Trueを返す

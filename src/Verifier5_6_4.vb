@@ -67,7 +67,7 @@ Public Class Verifier5_6_4
         Dim RTC As RealTestContent = CType(TestManager.Instance.CurrentTestContent, RealTestContent)
         ' In the real exam the status comes from the per-project map keyed by this task's
         ' project row.
-        Dim ls As Word15Status = CType(RTC.LastStatuses(TaskRow.ProjectRow), Word15Status)
+        Dim ls As Word15Status = RTC.LastStatuses(TaskRow.ProjectRow)
 
         If Not (IsSameMacro(ls, "下線と縮小", AnswerMacroCode_a) _
             Or IsSameMacro(ls, "下線と縮小", AnswerMacroCode_b)) Then Return False
@@ -96,7 +96,7 @@ Public Class Verifier5_6_4
         ' Returns Nothing, not an empty list, when there is no paragraph.
         If p Is Nothing Then Return Nothing
         For Each r As DocumentFormat.OpenXml.Wordprocessing.Run In _
-            DirectCast(p, DocumentFormat.OpenXml.OpenXmlElement).Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Run)
+            p.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Run)
 
             ' An empty targetText makes Substring throw.
             If r.InnerText.Contains(targetText.Substring(0, 1)) And startAdd = False Then
@@ -124,14 +124,14 @@ Public Class Verifier5_6_4
         Dim Macros As Dictionary(Of String, String) = LastStatus.MacroNamesAndBody
         ' A macro of another name, or none, fails.
         If Not Macros.ContainsKey(MacroName) Then Return False
-        Dim strs() As String = Split(Macros(MacroName), vbCrLf)
-        If strs Is Nothing Then Return False
+        Dim lines() As String = Split(Macros(MacroName), vbCrLf)
+        If lines Is Nothing Then Return False
 
         ' A trailing CRLF adds an extra empty element and so fails this count.
-        If strs.Count <> AnswerMacroCode.Count Then Return False
+        If lines.Count <> AnswerMacroCode.Count Then Return False
         For i As Integer = 0 To AnswerMacroCode.Count - 1
             ' Ordinal, case-sensitive comparison; spacing differences fail.
-            If Not AnswerMacroCode(i).Equals(strs(i)) Then Return False
+            If Not AnswerMacroCode(i).Equals(lines(i)) Then Return False
         Next
         Return True
 

@@ -42,10 +42,10 @@ Public Class Verifier5_7_3
         ' Ordinal, case-sensitive comparison, so a path differing only in letter case fails.
         If Not String.Equals(ResultInfo.FullName, AnswerInfo.FullName) Then Return False
 
-        Dim tLastName As String = XLGetCellValue(ResultInfo.FullName, "Sheet1", "E5")
+        Dim tAddress As String = XLGetCellValue(ResultInfo.FullName, "Sheet1", "E5")
         ' The asterisk is matched literally, since Equals does no wildcard matching. A missing
         ' cell returns Nothing and throws here.
-        If Not tLastName.Equals(AnswerText) Then Return False
+        If Not tAddress.Equals(AnswerText) Then Return False
 
         'ウィザード実行結果を確認
         For i As Integer = 0 To TargetTexts.Count - 1
@@ -58,16 +58,16 @@ Public Class Verifier5_7_3
 
                     ' InnerText joins field code and shown result, for example "3年" + "
                     ' MERGEFIELD クラス " + "1組".
-                    If Not DirectCast(targetP, DocumentFormat.OpenXml.OpenXmlElement).InnerText.Equals(
+                    If Not targetP.InnerText.Equals(
                         "3年 MERGEFIELD クラス 1組") Then Return False
 
                 Case 1
 
                     ' Accepts the plain result or the DBCHAR form whose result is full-width.
                     ' And evaluates both sides, failing only when neither matches.
-                    If Not DirectCast(targetP, DocumentFormat.OpenXml.OpenXmlElement).InnerText.Equals(
+                    If Not targetP.InnerText.Equals(
                                   " MERGEFIELD  氏名 Marian Adams様") And
-                        Not DirectCast(targetP, DocumentFormat.OpenXml.OpenXmlElement).InnerText.Equals(
+                        Not targetP.InnerText.Equals(
                                   " MERGEFIELD  氏名 \* DBCHAR Ｍａｒｉａｎ　Ａｄａｍｓ様") Then Return False         'ドキュメント内は全角スペース
             End Select
 
