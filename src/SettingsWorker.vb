@@ -153,12 +153,10 @@ Public Class SettingsWorker2_4_4
     ''' Name, "16", is also the folder name used inside the backup roots.
     ''' </summary>
     Friend Shared Function GetRoamingBuildingBlocksPath(subFolder As String) As DirectoryInfo
-        Dim relativeFolderPath As String = String.Empty
-        relativeFolderPath = String.Format("Microsoft\Document Building Blocks\1041\{0}", subFolder)
+        Dim relativeFolderPath As String = String.Format("Microsoft\Document Building Blocks\1041\{0}", subFolder)
         If String.IsNullOrEmpty(relativeFolderPath) Then Return Nothing
         Dim dir As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
-        Dim buildingblocksdir As New DirectoryInfo(Path.Combine(dir.FullName, relativeFolderPath))
-        Return buildingblocksdir
+        Return New DirectoryInfo(Path.Combine(dir.FullName, relativeFolderPath))
     End Function
 
     ''' <summary>
@@ -172,7 +170,7 @@ Public Class SettingsWorker2_4_4
         Try
             My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupPath.FullName, target.Name), True)
         Catch exIO As IOException
-            LogUtility.WriteException(exIO, TraceEventType.[Error], "BackupDirectory")
+            LogUtility.WriteException(exIO, TraceEventType.Error, "BackupDirectory")
         End Try
 
         ' Only top-level files are deleted, and subfolders stay. A file that cannot be deleted
@@ -198,7 +196,7 @@ Public Class SettingsWorker2_4_4
         Try
             My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupWorkPath.FullName, target.Name), True)
         Catch exIO As IOException
-            LogUtility.WriteException(exIO, TraceEventType.[Error], "BackupWorkDirectory")
+            LogUtility.WriteException(exIO, TraceEventType.Error, "BackupWorkDirectory")
         End Try
 
         For Each file As FileInfo In target.GetFiles()
@@ -301,12 +299,10 @@ Public Class SettingsWorker2_4_3
 
 
     Friend Shared Function GetRoamingBuildingBlocksPath(subFolder As String) As DirectoryInfo
-        Dim relativeFolderPath As String = String.Empty
-        relativeFolderPath = String.Format("Microsoft\Document Building Blocks\1041\{0}", subFolder)
+        Dim relativeFolderPath As String = String.Format("Microsoft\Document Building Blocks\1041\{0}", subFolder)
         If String.IsNullOrEmpty(relativeFolderPath) Then Return Nothing
         Dim dir As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
-        Dim buildingblocksdir As New DirectoryInfo(Path.Combine(dir.FullName, relativeFolderPath))
-        Return buildingblocksdir
+        Return New DirectoryInfo(Path.Combine(dir.FullName, relativeFolderPath))
     End Function
 
     Private Sub BackupDirectory(ByVal target As DirectoryInfo, ByVal ignoreFileName As String)
@@ -315,7 +311,7 @@ Public Class SettingsWorker2_4_3
         Try
             My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupPath.FullName, target.Name), True)
         Catch exIO As IOException
-            LogUtility.WriteException(exIO, TraceEventType.[Error], "BackupDirectory")
+            LogUtility.WriteException(exIO, TraceEventType.Error, "BackupDirectory")
         End Try
 
         For Each file As FileInfo In target.GetFiles()
@@ -334,7 +330,7 @@ Public Class SettingsWorker2_4_3
         Try
             My.Computer.FileSystem.CopyDirectory(target.FullName, Path.Combine(Me.GetBackupWorkPath.FullName, target.Name), True)
         Catch exIO As IOException
-            LogUtility.WriteException(exIO, TraceEventType.[Error], "BackupWorkDirectory")
+            LogUtility.WriteException(exIO, TraceEventType.Error, "BackupWorkDirectory")
         End Try
 
         For Each file As FileInfo In target.GetFiles()

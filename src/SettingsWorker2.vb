@@ -98,11 +98,10 @@ Public Class SettingsWorker2
         WordRegistry(Of Integer).DeveloperTools.SetValueToRegistry(values.DeveloperTools)
 
         ' Theme
-        Dim themefilename As String = ThemaFileName
         ' The theme file is removed both where FileUtility.ResourceFileInDocument places it
         ' and from the roaming theme folder. A file that cannot be deleted is left as it is.
-        Me.deleteDocFile(themefilename)
-        Me.deleteTargetFile(GetRoamingThemePath.FullName, themefilename)
+        Me.deleteDocFile(ThemaFileName)
+        Me.deleteTargetFile(GetRoamingThemePath.FullName, ThemaFileName)
 
     End Sub
 
@@ -131,8 +130,7 @@ Public Class SettingsWorker2
     ''' </summary>
     Private Shared Function GetRoamingThemePath() As DirectoryInfo
         Dim dir As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
-        Dim themedir As New DirectoryInfo(Path.Combine(dir.FullName, "Microsoft\Templates\Document Themes"))
-        Return themedir
+        Return New DirectoryInfo(Path.Combine(dir.FullName, "Microsoft\Templates\Document Themes"))
     End Function
 
 End Class

@@ -64,15 +64,13 @@ Public Class SettingsWorker3_1_3
     End Sub
 
     Friend Shared Function GetRoamingBuildingBlocksPath(subFolder As String) As DirectoryInfo
-        Dim formatString As String = String.Empty
-        formatString = String.Format("Microsoft\Document Building Blocks\1041\{0}", subFolder)
-        If String.IsNullOrEmpty(formatString) Then
+        Dim relativeFolderPath As String = String.Format("Microsoft\Document Building Blocks\1041\{0}", subFolder)
+        If String.IsNullOrEmpty(relativeFolderPath) Then
             Return Nothing
         End If
         ' Example result: %APPDATA%\Microsoft\Document Building Blocks\1041\16.
         Dim roaming As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
-        Dim target As New DirectoryInfo(IO.Path.Combine(roaming.FullName, formatString))
-        Return target
+        Return New DirectoryInfo(IO.Path.Combine(roaming.FullName, relativeFolderPath))
     End Function
 
     Private Sub BackupDirectory(target As DirectoryInfo, ignoreFileName As String)
@@ -86,8 +84,7 @@ Public Class SettingsWorker3_1_3
             End Try
             ' GetFiles lists only the top level, so subfolders are left as they are. A file that
             ' throws IOException on delete stays in place without any log entry.
-            Dim files As FileInfo() = target.GetFiles
-            For Each file As FileInfo In files
+            For Each file As FileInfo In target.GetFiles()
                 If file.Name.Equals(ignoreFileName) Then
                     Continue For
                 End If
@@ -106,8 +103,7 @@ Public Class SettingsWorker3_1_3
             Catch ex As IOException
                 LogUtility.WriteException(ex, TraceEventType.Error, "BackupWorkDirectory")
             End Try
-            Dim files As FileInfo() = target.GetFiles
-            For Each file As FileInfo In files
+            For Each file As FileInfo In target.GetFiles()
                 If file.Name.Equals(ignoreFileName) Then
                     Continue For
                 End If
@@ -123,8 +119,7 @@ Public Class SettingsWorker3_1_3
         ' Every file in the live folder is cleared first, including the ignored one, so files
         ' added during the task do not remain.
         If restoreTo.Exists Then
-            Dim files As FileInfo() = restoreTo.GetFiles
-            For Each file As FileInfo In files
+            For Each file As FileInfo In restoreTo.GetFiles()
                 Try
                     file.Delete()
                 Catch ex As IOException
@@ -133,8 +128,7 @@ Public Class SettingsWorker3_1_3
         End If
         ' If there is no backup, the live folder is left without files.
         If backUp.Exists Then
-            Dim files As FileInfo() = backUp.GetFiles
-            For Each file As FileInfo In files
+            For Each file As FileInfo In backUp.GetFiles()
                 ' The ignored file is never copied back, even when the backup holds it.
                 If ignoreFileName.Equals(file.Name) Then
                     Continue For

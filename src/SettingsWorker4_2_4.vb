@@ -10,17 +10,17 @@ Public Class SettingsWorker4_2_4
 
     Protected Overrides Sub BackupSettingsInner(ByVal mode As AbstractSettingsWorker.RestoreMode)
 
-        ' Only Normal and Work assign func, and every path below is built from it.
-        Dim func As AbstractSettingsWorker.GetBackupPathMethod = Nothing
+        ' Only Normal and Work assign getBackupFolder, and every path below is built from it.
+        Dim getBackupFolder As AbstractSettingsWorker.GetBackupPathMethod = Nothing
         Select Case mode
             Case RestoreMode.Normal
-                func = AddressOf GetBackupPath
+                getBackupFolder = AddressOf GetBackupPath
             Case RestoreMode.Work
-                func = AddressOf GetBackupWorkPath
+                getBackupFolder = AddressOf GetBackupWorkPath
         End Select
         Try
             Dim src = GetThemeFileInfo()
-            Dim backup As New FileInfo(IO.Path.Combine(func().FullName, src.Name))
+            Dim backup As New FileInfo(IO.Path.Combine(getBackupFolder().FullName, src.Name))
             ' An older backup is removed first because CopyTo does not overwrite. If the theme
             ' file is absent, the backup is still removed, so a later restore leaves no file.
             If backup.Exists Then
@@ -35,15 +35,15 @@ Public Class SettingsWorker4_2_4
     End Sub
 
     Protected Overrides Sub RestoreSettingsInner(ByVal mode As AbstractSettingsWorker.RestoreMode)
-        Dim func As AbstractSettingsWorker.GetBackupPathMethod = Nothing
+        Dim getBackupFolder As AbstractSettingsWorker.GetBackupPathMethod = Nothing
         Select Case mode
             Case RestoreMode.Normal
-                func = AddressOf GetBackupPath
+                getBackupFolder = AddressOf GetBackupPath
             Case RestoreMode.Work
-                func = AddressOf GetBackupWorkPath
+                getBackupFolder = AddressOf GetBackupWorkPath
         End Select
         ' ThemeFileName equals the src.Name used during backup.
-        Dim backup As New FileInfo(IO.Path.Combine(func().FullName, ThemeFileName))
+        Dim backup As New FileInfo(IO.Path.Combine(getBackupFolder().FullName, ThemeFileName))
         Dim themeFileInfo = GetThemeFileInfo()
         ' The live file is deleted before the copy so the restore reproduces the saved state,
         ' including absence. Nothing here catches IOException.
@@ -68,8 +68,7 @@ Public Class SettingsWorker4_2_4
     End Function
     Private Shared Function GetRoamingThemeColorsPath() As DirectoryInfo
         Dim roaming As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
-        Dim themePath As New DirectoryInfo(IO.Path.Combine(roaming.FullName, "Microsoft\Templates\Document Themes\Theme Colors"))
-        Return themePath
+        Return New DirectoryInfo(IO.Path.Combine(roaming.FullName, "Microsoft\Templates\Document Themes\Theme Colors"))
     End Function
 
 End Class

@@ -8,15 +8,15 @@ Public Class SettingsWorker4_3_1
     Inherits AbstractSettingsWorker
 
     Protected Overrides Sub BackupSettingsInner(ByVal mode As AbstractSettingsWorker.RestoreMode)
-        Dim keepEdit = WordRegistry(Of Integer).VBAWarnings.GetRegistoryInfo()
-        Dim value As New Values With {
-                .VBAWarnings = keepEdit.Value
+        Dim vbaWarningsInfo = WordRegistry(Of Integer).VBAWarnings.GetRegistoryInfo()
+        Dim currentValues As New Values With {
+                .VBAWarnings = vbaWarningsInfo.Value
             }
         Select Case mode
             Case RestoreMode.Normal
-                _userValues = value
+                _userValues = currentValues
             Case RestoreMode.Work
-                _workValues = value
+                _workValues = currentValues
         End Select
     End Sub
 

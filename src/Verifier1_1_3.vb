@@ -22,23 +22,23 @@ Public Class Verifier1_1_3
         End If
 
         ' Opened read-only, so grading does not modify the saved template.
-        Using doc0 = WordprocessingDocument.Open(GetBuildingBlocksInfo.FullName, False)
-            If doc0 Is Nothing Then
+        Using template = WordprocessingDocument.Open(GetBuildingBlocksInfo.FullName, False)
+            If template Is Nothing Then
                 Return False
             End If
 
-            If doc0.MainDocumentPart Is Nothing Then
+            If template.MainDocumentPart Is Nothing Then
                 Return False
             End If
-            If doc0.MainDocumentPart.GlossaryDocumentPart Is Nothing Then
+            If template.MainDocumentPart.GlossaryDocumentPart Is Nothing Then
                 Return False
             End If
-            If doc0.MainDocumentPart.GlossaryDocumentPart.RootElement Is Nothing Then
+            If template.MainDocumentPart.GlossaryDocumentPart.RootElement Is Nothing Then
                 Return False
             End If
 
             ' 「ドキュメント のパーツ」の中で、 Val が "補足事項" のものを検索します
-            Dim dpn = doc0.MainDocumentPart.GlossaryDocumentPart.RootElement.Descendants(Of DocPartName).Where(Function(n) n.Val IsNot Nothing AndAlso n.Val.Value = "補足事項").FirstOrDefault
+            Dim dpn = template.MainDocumentPart.GlossaryDocumentPart.RootElement.Descendants(Of DocPartName).Where(Function(n) n.Val IsNot Nothing AndAlso n.Val.Value = "補足事項").FirstOrDefault
             If dpn Is Nothing Then
                 Return False
             End If
@@ -92,18 +92,18 @@ Public Class Verifier1_1_3
             End If
 
             ' 「ビルディング ブロック定義」本文内の部品数
-            Dim rects = bb.DocPartBody.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)
-            If rects.Count <> 1 Then
+            Dim drawings = bb.DocPartBody.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)
+            If drawings.Count <> 1 Then
                 Return False
             End If
 
             ' 「ビルディング ブロック定義」本文内の field コード
-            Dim instrText = Me.GetCombinedInstrText(bb.DocPartBody)
+            Dim workInstrText = Me.GetCombinedInstrText(bb.DocPartBody)
 
             '解答ファイルの先頭段落の field コード
-            Dim answer = Me.GetCombinedInstrText(Me.AnswerDocument.Paragraphs.FirstOrDefault.Source)
+            Dim answerInstrText = Me.GetCombinedInstrText(Me.AnswerDocument.Paragraphs.FirstOrDefault.Source)
 
-            If instrText.Equals(answer) = False Then
+            If workInstrText.Equals(answerInstrText) = False Then
                 Return False
             End If
         End Using

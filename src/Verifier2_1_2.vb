@@ -58,14 +58,14 @@ Public Class Verifier2_1_2
 
         ' This counts direct runs holding exactly one page-type break. Breaks inside hyperlinks or
         ' other containers are not seen.
-        Dim pageBreakify = workPara.Elements(Of Run)().Where(Function(r)
+        Dim pageBreakRunCount = workPara.Elements(Of Run)().Where(Function(r)
                                                                   Return r.Elements(Of Break)().Where(Function(br)
                                                                                                           Return br.Type.Value = BreakValues.Page
                                                                                                       End Function).Count() = 1
                                                               End Function).Count()
 
         ' ページ区切りがあるか
-        If pageBreakify = 0 Then Return False
+        If pageBreakRunCount = 0 Then Return False
 
         ' i = 1 and 2 compare, by text only, the two paragraphs just before the target with the
         ' paragraphs at the same positions in the answer.

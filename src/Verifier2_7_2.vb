@@ -31,12 +31,12 @@ Public Class Verifier2_7_2
             End If
 
             '下線が設定されていたらOK
-            Dim proper As RunProperties = r.RunProperties
-            If proper Is Nothing Then
+            Dim rPr As RunProperties = r.RunProperties
+            If rPr Is Nothing Then
                 Return False
             End If
             ' Only a double underline passes. Single, thick or other underline styles fail.
-            If Not UnderlineValues.Double.Equals(proper.Underline?.Val?.Value) Then
+            If Not UnderlineValues.Double.Equals(rPr.Underline?.Val?.Value) Then
                 Return False
             End If
         Next

@@ -52,38 +52,38 @@ Public Class Verifier3_1_1
         '罫線「黒」color"000000"
 
         '上罫線
-        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(DirectCast(workStyle.StyleParagraphProperties?.ParagraphBorders?.TopBorder, BorderType)?.Color, DirectCast(answerStyle.StyleParagraphProperties.ParagraphBorders.TopBorder, BorderType).Color, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workStyle.StyleParagraphProperties?.ParagraphBorders?.TopBorder?.Color, answerStyle.StyleParagraphProperties.ParagraphBorders.TopBorder.Color, Nothing) Then
             ' Color is compared as a string, so "000000" and "auto" count as different.
             Return False
         End If
         '下罫線
-        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(DirectCast(workStyle.StyleParagraphProperties?.ParagraphBorders?.BottomBorder, BorderType)?.Color, DirectCast(answerStyle.StyleParagraphProperties.ParagraphBorders.BottomBorder, BorderType).Color, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workStyle.StyleParagraphProperties?.ParagraphBorders?.BottomBorder?.Color, answerStyle.StyleParagraphProperties.ParagraphBorders.BottomBorder.Color, Nothing) Then
             Return False
         End If
         '左罫線
-        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(DirectCast(workStyle.StyleParagraphProperties?.ParagraphBorders?.LeftBorder, BorderType)?.Color, DirectCast(answerStyle.StyleParagraphProperties.ParagraphBorders.LeftBorder, BorderType).Color, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workStyle.StyleParagraphProperties?.ParagraphBorders?.LeftBorder?.Color, answerStyle.StyleParagraphProperties.ParagraphBorders.LeftBorder.Color, Nothing) Then
             Return False
         End If
         '右罫線
-        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(DirectCast(workStyle.StyleParagraphProperties?.ParagraphBorders?.RightBorder, BorderType)?.Color, DirectCast(answerStyle.StyleParagraphProperties.ParagraphBorders.RightBorder, BorderType).Color, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workStyle.StyleParagraphProperties?.ParagraphBorders?.RightBorder?.Color, answerStyle.StyleParagraphProperties.ParagraphBorders.RightBorder.Color, Nothing) Then
             Return False
         End If
 
         '上罫線
-        If Not IsSameVal_OpenXmlSimpleType(Of UInt32Value)(DirectCast(workStyle.StyleParagraphProperties?.ParagraphBorders?.TopBorder, BorderType)?.Size, DirectCast(answerStyle.StyleParagraphProperties.ParagraphBorders.TopBorder, BorderType).Size, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(Of UInt32Value)(workStyle.StyleParagraphProperties?.ParagraphBorders?.TopBorder?.Size, answerStyle.StyleParagraphProperties.ParagraphBorders.TopBorder.Size, Nothing) Then
             ' Border size is measured in eighths of a point, so a 0.5 pt border is stored as 4.
             Return False
         End If
         '下罫線
-        If Not IsSameVal_OpenXmlSimpleType(Of UInt32Value)(DirectCast(workStyle.StyleParagraphProperties?.ParagraphBorders?.BottomBorder, BorderType)?.Size, DirectCast(answerStyle.StyleParagraphProperties.ParagraphBorders.BottomBorder, BorderType).Size, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(Of UInt32Value)(workStyle.StyleParagraphProperties?.ParagraphBorders?.BottomBorder?.Size, answerStyle.StyleParagraphProperties.ParagraphBorders.BottomBorder.Size, Nothing) Then
             Return False
         End If
         '左罫線
-        If Not IsSameVal_OpenXmlSimpleType(Of UInt32Value)(DirectCast(workStyle.StyleParagraphProperties?.ParagraphBorders?.LeftBorder, BorderType)?.Size, DirectCast(answerStyle.StyleParagraphProperties.ParagraphBorders.LeftBorder, BorderType).Size, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(Of UInt32Value)(workStyle.StyleParagraphProperties?.ParagraphBorders?.LeftBorder?.Size, answerStyle.StyleParagraphProperties.ParagraphBorders.LeftBorder.Size, Nothing) Then
             Return False
         End If
         '右罫線
-        If Not IsSameVal_OpenXmlSimpleType(Of UInt32Value)(DirectCast(workStyle.StyleParagraphProperties?.ParagraphBorders?.RightBorder, BorderType)?.Size, DirectCast(answerStyle.StyleParagraphProperties.ParagraphBorders.RightBorder, BorderType).Size, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(Of UInt32Value)(workStyle.StyleParagraphProperties?.ParagraphBorders?.RightBorder?.Size, answerStyle.StyleParagraphProperties.ParagraphBorders.RightBorder.Size, Nothing) Then
             Return False
         End If
 
@@ -94,7 +94,7 @@ Public Class Verifier3_1_1
         End If
 
         '簡単に適用にチェックが入っている
-        If workStyle.PrimaryStyle Is Nothing OrElse DirectCast(workStyle.PrimaryStyle, OnOffOnlyType).Val IsNot Nothing Then
+        If workStyle.PrimaryStyle Is Nothing OrElse workStyle.PrimaryStyle.Val IsNot Nothing Then
             ' The primary-style element must be present with no val attribute. An explicit val fails, even
             ' one set to on.
             Return False

@@ -23,7 +23,7 @@ Public Class Verifier3_2_1
         '①選択範囲を含むパラグラフを取得
 
         Dim ParagraphWork As Paragraph = WorkDocument.GetParagraph(TargetText, True, False, True)
-        Dim ParagraphReturn As Paragraph = AnswerDocument.GetParagraph(TargetText, True, False, True)
+        Dim ParagraphAnswer As Paragraph = AnswerDocument.GetParagraph(TargetText, True, False, True)
 
         If ParagraphWork Is Nothing Then
             Return False
@@ -31,11 +31,11 @@ Public Class Verifier3_2_1
 
         '②開始を指定するfield_charを持つRunと終了を指定するfield_charを持つRunを取得してその間にあるRun（配列）を取得する
 
-        Dim RunssWork As IEnumerable(Of Run) = GetRuns(ParagraphWork)
+        Dim WorkRuns As IEnumerable(Of Run) = GetRuns(ParagraphWork)
 
         '③囲まれたFieldCode要素のテキストを取得する
 
-        Dim WorkText = GetFieldCodeText(RunssWork)
+        Dim WorkText = GetFieldCodeText(WorkRuns)
 
         If Not WorkText.Equals(AnswerText) Then Return False
 
@@ -49,41 +49,39 @@ Public Class Verifier3_2_1
 
         '技:1  フィールドの開始（FieldCharType = Begin）を持つ最初のRunを特定
 
-        Dim RunsFirstChar As Run
+        Dim beginRun As Run
 
-        RunsFirstChar = paragraph.Descendants(Of Run).FirstOrDefault(Function(r) r.Descendants(Of FieldChar).FirstOrDefault IsNot Nothing AndAlso r.Descendants(Of FieldChar).FirstOrDefault.FieldCharType.Value = FieldCharValues.Begin)
+        beginRun = paragraph.Descendants(Of Run).FirstOrDefault(Function(r) r.Descendants(Of FieldChar).FirstOrDefault IsNot Nothing AndAlso r.Descendants(Of FieldChar).FirstOrDefault.FieldCharType.Value = FieldCharValues.Begin)
 
-        If RunsFirstChar Is Nothing Then
+        If beginRun Is Nothing Then
             Return Nothing
         End If
-        Dim F_Founded As Integer = RunsCollection.IndexOf(RunsFirstChar)
+        Dim beginIndex As Integer = RunsCollection.IndexOf(beginRun)
 
         '技:2  フィールドの終了（FieldCharType = End）を持つ最初のRunを特定
 
-        Dim RunsFieldLast As Run
+        Dim endRun As Run
 
         ' The first End closes the first field; with a nested field, its End comes first, so only
         ' the inner part would be compared.
-        RunsFieldLast = paragraph.Descendants(Of Run).FirstOrDefault(Function(r) r.Descendants(Of FieldChar).FirstOrDefault IsNot Nothing AndAlso r.Descendants(Of FieldChar).FirstOrDefault.FieldCharType.Value = FieldCharValues.End)
+        endRun = paragraph.Descendants(Of Run).FirstOrDefault(Function(r) r.Descendants(Of FieldChar).FirstOrDefault IsNot Nothing AndAlso r.Descendants(Of FieldChar).FirstOrDefault.FieldCharType.Value = FieldCharValues.End)
 
-        If RunsFieldLast Is Nothing Then
+        If endRun Is Nothing Then
             Return Nothing
         End If
-        Dim L_Founded As Integer = RunsCollection.IndexOf(RunsFieldLast)        'indexだけ必要
+        Dim endIndex As Integer = RunsCollection.IndexOf(endRun)        'indexだけ必要
 
-        Dim Runss_Retake As IEnumerable(Of Run)          'フィールドの開始と終了の間にあるRunを選択
+        'フィールドの開始と終了の間にあるRunを選択
 
         ' Strict bounds leave out the Begin and End runs; if End comes before Begin the result is
         ' empty.
-        Runss_Retake = RunsCollection.Where(Function(r) F_Founded < RunsCollection.IndexOf(r) AndAlso RunsCollection.IndexOf(r) < L_Founded)
-
-        Return Runss_Retake
+        Return RunsCollection.Where(Function(r) beginIndex < RunsCollection.IndexOf(r) AndAlso RunsCollection.IndexOf(r) < endIndex)
 
     End Function
 
     Private Function GetFieldCodeText(Runs As IEnumerable(Of Run)) As String
 
-        Dim str As New StringBuilder
+        Dim sb As New StringBuilder
 
         For Each run In Runs '配列内をeachで回し
 
@@ -95,14 +93,14 @@ Public Class Verifier3_2_1
 
                 If RunFieldCodeInner IsNot Nothing Then 'Nothingでない場合にAppend
 
-                    str.Append(RunFieldCodeInner)
+                    sb.Append(RunFieldCodeInner)
                 End If
 
             Next
 
         Next
 
-        Return str.ToString
+        Return sb.ToString
 
     End Function
 

@@ -16,7 +16,7 @@ Public Class Verifier3_4_3
 		'【再現】最後のセクションのフッターにページフィールドを挿入した場合、最後のセクションプロパティにフッター参照が格納される
 		Dim SectionPropertiesWork As SectionProperties = WorkDocument.Body.Descendants(Of SectionProperties).LastOrDefault
 		' Reads the Default-type footer of the last section properties in the body.
-		Dim FooterReference As FooterReference = SectionPropertiesWork.Elements(Of FooterReference).FirstOrDefault(Function(hr) hr.Type.Value = HeaderFooterValues.Default)
+		Dim FooterReference As FooterReference = SectionPropertiesWork.Elements(Of FooterReference).FirstOrDefault(Function(fr) fr.Type.Value = HeaderFooterValues.Default)
 		If FooterReference Is Nothing Then Return False
 		Dim FooterWork As Footer = GetFooter(WorkDocument, FooterReference.Id.Value)
 
@@ -44,9 +44,9 @@ Public Class Verifier3_4_3
 
 		Dim sb As New StringBuilder
 		For Each Item As Run In Runs
-			Dim TagName As String = CType(Item, Run).InnerText
-			If TagName IsNot Nothing And TagName.Contains("MERGEFORMAT") Then
-				sb.Append(TagName)
+			Dim runText As String = Item.InnerText
+			If runText IsNot Nothing And runText.Contains("MERGEFORMAT") Then
+				sb.Append(runText)
 			End If
 		Next
 

@@ -14,16 +14,16 @@ Public Class Verifier3_7_3
         ' The work document must have a theme with theme elements.
         If sourceTheme Is Nothing Then Return False
 
-        Dim sourceTiElements As DocumentFormat.OpenXml.Drawing.ThemeElements = sourceTheme.ThemeElements
-        If sourceTiElements Is Nothing Then Return False
+        Dim sourceThemeElements As DocumentFormat.OpenXml.Drawing.ThemeElements = sourceTheme.ThemeElements
+        If sourceThemeElements Is Nothing Then Return False
 
         Dim answerTheme As DocumentFormat.OpenXml.Drawing.Theme =
             MyBase.AnswerDocument.Document.MainDocumentPart.ThemePart.Theme
 
-        Dim answerTheElements As DocumentFormat.OpenXml.Drawing.ThemeElements = answerTheme.ThemeElements
+        Dim answerThemeElements As DocumentFormat.OpenXml.Drawing.ThemeElements = answerTheme.ThemeElements
 
-        Dim sourceFont As DocumentFormat.OpenXml.Drawing.FontScheme = sourceTiElements.FontScheme
-        Dim answerFont As DocumentFormat.OpenXml.Drawing.FontScheme = answerTheElements.FontScheme
+        Dim sourceFont As DocumentFormat.OpenXml.Drawing.FontScheme = sourceThemeElements.FontScheme
+        Dim answerFont As DocumentFormat.OpenXml.Drawing.FontScheme = answerThemeElements.FontScheme
 
         ' Font scheme names must match first. After that, the major and minor fonts are compared
         ' separately.

@@ -73,14 +73,14 @@ Public Class Verifier4_2_1
         ' Empty paragraphs have no text to search by, so they are matched by position among
         ' body children; where the answer body holds no Paragraph at the same index, the check fails.
         For Each p In WorkDocument.Body.Elements(Of Paragraph).Where(Function(para) para.InnerText = "")
-            Dim I = WorkDocument.Body.ChildElements.IndexOf(p)
-            Dim A = TryCast(AnswerDocument.Body.ChildElements.ElementAtOrDefault(I), Paragraph)
-            If A Is Nothing Then Return False
-            If A.ParagraphProperties Is Nothing Then
+            Dim index = WorkDocument.Body.ChildElements.IndexOf(p)
+            Dim answerParagraph = TryCast(AnswerDocument.Body.ChildElements.ElementAtOrDefault(index), Paragraph)
+            If answerParagraph Is Nothing Then Return False
+            If answerParagraph.ParagraphProperties Is Nothing Then
                 If p.ParagraphProperties IsNot Nothing Then Return False
             Else
                 If p.ParagraphProperties Is Nothing Then Return False
-                If IsSameVal_OpenXmlLeafElement(Of Indentation)(p.ParagraphProperties.Indentation, A.ParagraphProperties.Indentation) = False Then Return False
+                If IsSameVal_OpenXmlLeafElement(Of Indentation)(p.ParagraphProperties.Indentation, answerParagraph.ParagraphProperties.Indentation) = False Then Return False
             End If
 
         Next
@@ -91,7 +91,7 @@ Public Class Verifier4_2_1
         Dim rtc As RealTestContent = CType(TestManager.Instance.CurrentTestContent, RealTestContent)
         ' The status is looked up by the project row of the current real test instead of being
         ' taken from the office manager.
-        Dim LastStatus As Word16Manager.Word15Status = CType(rtc.LastStatuses(TaskRow.ProjectRow), Word16Manager.Word15Status)
+        Dim LastStatus As Word16Manager.Word15Status = rtc.LastStatuses(TaskRow.ProjectRow)
 
         If IsSameMacro(LastStatus, MacroName) = False Then Return False
         For Each rPrs As RunProperties In WorkDocument.Body.Descendants(Of RunProperties)()
@@ -119,14 +119,14 @@ Public Class Verifier4_2_1
         Next i
 
         For Each p In WorkDocument.Body.Elements(Of Paragraph).Where(Function(para) para.InnerText = "")
-            Dim I = WorkDocument.Body.ChildElements.IndexOf(p)
-            Dim A = TryCast(AnswerDocument.Body.ChildElements.ElementAtOrDefault(I), Paragraph)
-            If A Is Nothing Then Return False
-            If A.ParagraphProperties Is Nothing Then
+            Dim index = WorkDocument.Body.ChildElements.IndexOf(p)
+            Dim answerParagraph = TryCast(AnswerDocument.Body.ChildElements.ElementAtOrDefault(index), Paragraph)
+            If answerParagraph Is Nothing Then Return False
+            If answerParagraph.ParagraphProperties Is Nothing Then
                 If p.ParagraphProperties IsNot Nothing Then Return False
             Else
                 If p.ParagraphProperties Is Nothing Then Return False
-                If IsSameVal_OpenXmlLeafElement(Of Indentation)(p.ParagraphProperties.Indentation, A.ParagraphProperties.Indentation) = False Then Return False
+                If IsSameVal_OpenXmlLeafElement(Of Indentation)(p.ParagraphProperties.Indentation, answerParagraph.ParagraphProperties.Indentation) = False Then Return False
             End If
         Next
         Return True
@@ -143,7 +143,7 @@ Public Class Verifier4_2_1
         For i As Integer = 0 To AnswerMacroCode.Count - 1
             ' Answer lines starting with an apostrophe are VBA comments and are not compared;
             ' none of the current lines start that way.
-            If AnswerMacroCode(i).ToString.StartsWith("'") = False Then
+            If AnswerMacroCode(i).StartsWith("'") = False Then
                 If AnswerMacroCode(i).Equals(MacroCode(i)) = False Then Return False
             End If
         Next i

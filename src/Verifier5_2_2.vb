@@ -40,8 +40,8 @@ Public Class Verifier5_2_2
             If _text IsNot Nothing AndAlso _text.InnerText.Equals(TargetRunText) Then
 
                 'RunPropertiesに言語設定を含んではいないこと
-                For Each _laung In currentRun.Descendants(Of Languages)
-                    If _laung IsNot Nothing Then
+                For Each language In currentRun.Descendants(Of Languages)
+                    If language IsNot Nothing Then
                         '要素が存在している場合
                         Return False
                     End If

@@ -39,11 +39,11 @@ Public Class Verifier5_4_3
             Dim AnswerRuns As IEnumerable(Of Run) = AnswerParagraph.Elements(Of Run)()
             ' Equal counts keep the positional comparison below aligned.
             If Not WorkRuns.Count = AnswerRuns.Count Then Return False
-            For count As Integer = 0 To AnswerRuns.Count - 1
-                If (WorkRuns(count).RunProperties Is Nothing) Xor (AnswerRuns(count).RunProperties Is Nothing) Then Return False
-                If (WorkRuns(count).RunProperties Is Nothing) AndAlso (AnswerRuns(count).RunProperties Is Nothing) Then Continue For
+            For i As Integer = 0 To AnswerRuns.Count - 1
+                If (WorkRuns(i).RunProperties Is Nothing) Xor (AnswerRuns(i).RunProperties Is Nothing) Then Return False
+                If (WorkRuns(i).RunProperties Is Nothing) AndAlso (AnswerRuns(i).RunProperties Is Nothing) Then Continue For
                 ' Only the character style is compared. Other direct run formatting is ignored.
-                If Not IsSameVal_OpenXmlLeafElement(Of RunStyle)(WorkRuns(count).RunProperties.RunStyle, AnswerRuns(count).RunProperties.RunStyle) Then Return False
+                If Not IsSameVal_OpenXmlLeafElement(Of RunStyle)(WorkRuns(i).RunProperties.RunStyle, AnswerRuns(i).RunProperties.RunStyle) Then Return False
             Next
         Next
         Return True

@@ -28,16 +28,16 @@ Public Class Verifier5_5_2
 
         '作業ファイルの検証
         'クイックアクセスツールバーのリボンの表示
-        Dim work_pva = Me.GetPrintPreviewAndPrint(Me.WorkDocument)
+        Dim workShowsPrintPreview = Me.GetPrintPreviewAndPrint(Me.WorkDocument)
 
         '答えファイルの検証
         'クイックアクセスツールバーのリボンの表示
-        Dim answer_pva = Me.GetPrintPreviewAndPrint(Me.AnswerDocument)
+        Dim answerShowsPrintPreview = Me.GetPrintPreviewAndPrint(Me.AnswerDocument)
 
 
         ' Both sides are reduced to a Boolean. Two files that both lack the toolbar part therefore
         ' count as a match.
-        If work_pva.Equals(answer_pva) = False Then Return False
+        If workShowsPrintPreview.Equals(answerShowsPrintPreview) = False Then Return False
 
 
         Return True
@@ -50,30 +50,30 @@ Public Class Verifier5_5_2
     ''' </summary>
     Protected Overrides Function VerifyInnerMistake() As Boolean
 
-        Dim regPath = System.IO.Path.Combine(FileUtility.GetOfficeUiSettingsDirectory().FullName, "Word.officeUI")
-        Dim regfile As FileInfo = New FileInfo(regPath)
+        Dim officeUiPath = System.IO.Path.Combine(FileUtility.GetOfficeUiSettingsDirectory().FullName, "Word.officeUI")
+        Dim officeUiFile As FileInfo = New FileInfo(officeUiPath)
 
         'レジストリファイルが存在しない場合は規定値が適用されているので合格 
-        If regfile.Exists = False Then Return True
+        If officeUiFile.Exists = False Then Return True
 
         Dim oXML As XmlDocument = New XmlDocument()
         ' Without a resolver, any DTD or external entity named in the file is not fetched while
         ' loading.
         oXML.XmlResolver = Nothing
 
-        oXML.Load(regfile.FullName)
+        oXML.Load(officeUiFile.FullName)
 
         Dim root As XmlElement = oXML.DocumentElement
 
         If root Is Nothing Then Return False
 
-        For Each rusult As XmlElement In root.GetElementsByTagName("mso:control")
+        For Each controlElement As XmlElement In root.GetElementsByTagName("mso:control")
 
             '対象のレジストリを発見
-            If rusult.GetAttribute("idQ") = "mso:ZoomTwoPages" Then
+            If controlElement.GetAttribute("idQ") = "mso:ZoomTwoPages" Then
                 ' Only the first matching control decides. The compare is case-sensitive, so
                 ' "False" or a missing attribute fails.
-                Return "false".Equals(rusult.GetAttribute("visible"))
+                Return "false".Equals(controlElement.GetAttribute("visible"))
             End If
 
         Next
@@ -94,28 +94,28 @@ Public Class Verifier5_5_2
         If part Is Nothing Then Return False
 
         '群1:CustomUI Part="CustomUIPart"
-        Dim group1 As DocumentFormat.OpenXml.Office.CustomUI.CustomUI = part.CustomUI
-        If group1 Is Nothing Then Return False
+        Dim customUiElement As DocumentFormat.OpenXml.Office.CustomUI.CustomUI = part.CustomUI
+        If customUiElement Is Nothing Then Return False
 
         '群2:CustomUI Part="Ribbon"
-        Dim group2 As DocumentFormat.OpenXml.Office.CustomUI.Ribbon = group1.Ribbon
-        If group2 Is Nothing Then Return False
+        Dim ribbonElement As DocumentFormat.OpenXml.Office.CustomUI.Ribbon = customUiElement.Ribbon
+        If ribbonElement Is Nothing Then Return False
 
         '群3:CustomUI Part="QuickAccessToolbar"
-        Dim group3 As DocumentFormat.OpenXml.Office.CustomUI.QuickAccessToolbar = group2.QuickAccessToolbar
-        If group3 Is Nothing Then Return False
+        Dim toolbarElement As DocumentFormat.OpenXml.Office.CustomUI.QuickAccessToolbar = ribbonElement.QuickAccessToolbar
+        If toolbarElement Is Nothing Then Return False
 
         '群4:CustomUI Part="DocumentSpecificQuickAccessToolbarControls"
-        Dim group4 As DocumentFormat.OpenXml.Office.CustomUI.DocumentSpecificQuickAccessToolbarControls = group3.DocumentSpecificQuickAccessToolbarControls
-        If group4 Is Nothing Then Return False
+        Dim documentControls As DocumentFormat.OpenXml.Office.CustomUI.DocumentSpecificQuickAccessToolbarControls = toolbarElement.DocumentSpecificQuickAccessToolbarControls
+        If documentControls Is Nothing Then Return False
 
         '群5:QuickAccessToolbarControlClone
-        Dim group5 As QuickAccessToolbarControlClone = group4.Descendants(Of QuickAccessToolbarControlClone).
+        Dim printPreviewClone As QuickAccessToolbarControlClone = documentControls.Descendants(Of QuickAccessToolbarControlClone).
             Where(Function(c) CStr(c.IdQ) = "mso:PrintPreviewAndPrint").FirstOrDefault
-        If group5 Is Nothing Then Return False
+        If printPreviewClone Is Nothing Then Return False
 
 
-        Return group5.Visible.Value
+        Return printPreviewClone.Visible.Value
     End Function
 
 End Class

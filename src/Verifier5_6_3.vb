@@ -14,13 +14,13 @@ Imports DocumentFormat.OpenXml.Wordprocessing
 Public Class Verifier5_6_3
     Inherits Zalrovan.Mos.Mos2019.Core.AbstractWordprocessingDocumentVerifier
 
-    Private Const answerText1 As String = "TITLE   \* MERGEFORMAT"
-    Private Const answerText2 As String = "家庭菜園のすすめ"
+    Private Const TitleFieldInstruction As String = "TITLE   \* MERGEFORMAT"
+    Private Const TitleText As String = "家庭菜園のすすめ"
     ''' <summary>
     ''' Pattern 2 expects the complex-field form: the instruction text and the title result joined
     ''' in one InnerText, including the leading space.
     ''' </summary>
-    Private Const answerText3 As String = " TITLE   \* MERGEFORMAT 家庭菜園のすすめ"
+    Private Const TitleFieldText As String = " TITLE   \* MERGEFORMAT 家庭菜園のすすめ"
 
     ''' <summary>
     ''' Pattern 1 is tried first. Pattern 2 decides only when pattern 1 fails.
@@ -54,16 +54,16 @@ Public Class Verifier5_6_3
 
         ' In a simple field the instruction is an attribute, so InnerText holds only the result.
         ' That is the only form the equality check on the title below can accept.
-        If (headerParagraph.InnerText.Contains(answerText1)) = False Then
+        If (headerParagraph.InnerText.Contains(TitleFieldInstruction)) = False Then
             'フィールドが含まれるか確認する
             Dim field = headerParagraph.Descendants(Of SimpleField).FirstOrDefault
             If field Is Nothing Then Return False
-            If (field.Instruction.InnerText.Contains(answerText1)) = False Then Return False
+            If (field.Instruction.InnerText.Contains(TitleFieldInstruction)) = False Then Return False
         End If
 
         'ドキュメントのタイトル：家庭菜園のすすめ
         '元の文書のタイトルがそのまま表示される
-        If (headerParagraph.InnerText.Equals(answerText2)) = False Then Return False
+        If (headerParagraph.InnerText.Equals(TitleText)) = False Then Return False
 
         '配置：左揃え
         '既定の配置がそのまま適用される
@@ -92,15 +92,15 @@ Public Class Verifier5_6_3
         Dim headerParagraph = targetHeader.Elements(Of Paragraph).FirstOrDefault
 
         ' Only the runs strictly between the begin and end field characters are used, so the
-        ' instruction and result runs must together spell answerText3.
+        ' instruction and result runs must together spell TitleFieldText.
         Dim runs = GetRuns(headerParagraph)
         If runs Is Nothing Then Return False
         ' Do the runs that represent the fields have the right form?
-        If GetRunsText(runs).Equals(answerText3) = False Then Return False
+        If GetRunsText(runs).Equals(TitleFieldText) = False Then Return False
 
         'ドキュメントのタイトル：家庭菜園のすすめ[改行]
         '元の文書のタイトルがそのまま表示される
-        If headerParagraph.InnerText.Equals(answerText3) = False Then Return False
+        If headerParagraph.InnerText.Equals(TitleFieldText) = False Then Return False
 
 
         '配置：左揃え
