@@ -66,13 +66,12 @@ Public Class SettingsWorker5
         End If
         WordRegistry(Of Integer).DeveloperTools.SetValueToRegistry(values.DeveloperTools)
         WordRegistry(Of Integer).AccessVBOM.SetValueToRegistry(values.AccessVBOM)
-        Dim SubDocFileName As String = ThemaFileName
 
         ' The theme file is removed from two places: the location
         ' FileUtility.ResourceFileInDocument gives for the name, and the roaming Document Themes
         ' folder.
-        deleteDocFile(SubDocFileName)
-        deleteTargetFile(GetRoamingThemePath.FullName, SubDocFileName)
+        deleteDocFile(ThemaFileName)
+        deleteTargetFile(GetRoamingThemePath.FullName, ThemaFileName)
     End Sub
 
     Protected Sub deleteDocFile(ByVal SubDocFileName As String)
@@ -87,9 +86,8 @@ Public Class SettingsWorker5
         End If
     End Sub
     Protected Sub deleteTargetFile(ByVal TargetFilePath As String, ByVal SubDocFileName As String)
-        Dim strPath As String = TargetFilePath
         ' Example: %APPDATA%\Microsoft\Templates\Document Themes\イベント_bp.thmx.
-        Dim targetFile As New FileInfo(Path.Combine(strPath, SubDocFileName))
+        Dim targetFile As New FileInfo(Path.Combine(TargetFilePath, SubDocFileName))
         If targetFile.Exists Then
             Try
                 targetFile.Delete()
@@ -112,7 +110,6 @@ Public Class SettingsWorker5
     Private Shared Function GetRoamingThemePath() As DirectoryInfo
         Dim roaming As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
         ' This is the Document Themes folder itself, not its Theme Colors subfolder.
-        Dim themePath As New DirectoryInfo(IO.Path.Combine(roaming.FullName, "Microsoft\Templates\Document Themes"))
-        Return themePath
+        Return New DirectoryInfo(IO.Path.Combine(roaming.FullName, "Microsoft\Templates\Document Themes"))
     End Function
 End Class

@@ -45,12 +45,12 @@ Public Class Verifier2_2_3
     Protected Overrides Function VerifyInner() As Boolean
 
         ' "タイトル" の検証
-        Dim TargetTitle As String = TargetText_Title
-        Dim AnswerTitle As String = TargetText_Title
-        Dim RunsTitle As String = RunsText_Title
-        ' Both the work and answer paragraphs are found by the same title text. RunsTitle is
+        Dim workParagraphText As String = TargetText_Title
+        Dim answerParagraphText As String = TargetText_Title
+        Dim expectedFieldText As String = RunsText_Title
+        ' Both the work and answer paragraphs are found by the same title text. expectedFieldText is
         ' compared with the text of the runs inside the field.
-        If Not Me.IsSameText(TargetTitle, AnswerTitle, RunsTitle) Then Return False
+        If Not Me.IsSameText(workParagraphText, answerParagraphText, expectedFieldText) Then Return False
 
         'ファイル名の検証
 
@@ -58,18 +58,18 @@ Public Class Verifier2_2_3
         If TestManager.Instance.CurrentTestContent.TestMode = TestMode.Production Then
             ' In production mode, the work file-name paragraph and its field result are
             ' expected to show the wx2-2-3 name. Other modes expect the longer name.
-            TargetTitle = TargetText_File
-            AnswerTitle = TargetText_File
-            RunsTitle = RunsText_File
+            workParagraphText = TargetText_File
+            answerParagraphText = TargetText_File
+            expectedFieldText = RunsText_File
         Else
             'OfficeLiveテストモードか？
-            TargetTitle = TargetText_File_2
-            AnswerTitle = TargetText_File
-            RunsTitle = RunsText_File_2
+            workParagraphText = TargetText_File_2
+            answerParagraphText = TargetText_File
+            expectedFieldText = RunsText_File_2
         End If
 
         ' The file-name check runs only after the title check has passed.
-        If Not Me.IsSameText(TargetTitle, AnswerTitle, RunsTitle) Then Return False
+        If Not Me.IsSameText(workParagraphText, answerParagraphText, expectedFieldText) Then Return False
 
         Return True
 
@@ -157,7 +157,7 @@ Public Class Verifier2_2_3
         If StartRun Is Nothing Then Return Nothing
 
         ' Indexes are positions among all descendant runs of the paragraph, in document order.
-        Dim StartIndex = Zalrovan.Mos.Mos2019.Core.EnumerableExtensions.IndexOf(R1, StartRun)
+        Dim StartIndex = R1.IndexOf(StartRun)
 
         ' “フィールドの終了(end)” の存在する index を取得する
         ' FieldCharプロパティのFieldCharTypeプロパティが"FieldCharValues.End"
@@ -172,15 +172,13 @@ Public Class Verifier2_2_3
 
         If EndRun Is Nothing Then Return Nothing
 
-        Dim EndIndex = Zalrovan.Mos.Mos2019.Core.EnumerableExtensions.IndexOf(R1, EndRun)
+        Dim EndIndex = R1.IndexOf(EndRun)
 
         ' 対象段落内のRun要素で2要素のindex範囲内にあるものを抽出
-        Dim MergeFieldRuns As IEnumerable(Of Run) = R1.Where(Function(r) StartIndex < Zalrovan.Mos.Mos2019.Core.EnumerableExtensions.IndexOf(R1, r) AndAlso Zalrovan.Mos.Mos2019.Core.EnumerableExtensions.IndexOf(R1, r) < EndIndex)
-
         ' Both bounds are exclusive, so the begin and end runs themselves are left out. The
         ' Where is deferred and calls IndexOf for every run, so its cost grows with the square
         ' of the run count.
-        Return MergeFieldRuns
+        Return R1.Where(Function(r) StartIndex < R1.IndexOf(r) AndAlso R1.IndexOf(r) < EndIndex)
     End Function
 
     ''' <summary>

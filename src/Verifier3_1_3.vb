@@ -15,7 +15,7 @@ Public Class Verifier3_1_3
     ''' DocPartBody.InnerText joins all text with no paragraph breaks, so this constant has no
     ''' separators between the heading and the body lines.
     ''' </summary>
-    Const InnerText As String = "🌸中央公園桜まつり4/1～4/2　10時～22時桜まつりのメインとなる会場は、中央公園エリアです。4/1は小中学校吹奏楽部のパレード、4/2はチャリティライブなどのパフォーマンスショーを開催します。周辺に露店が多数出店し、毎年大変な賑わいです。日没後は公園内の桜を照らすライトアップを楽しめます。"
+    Const ExpectedDocPartText As String = "🌸中央公園桜まつり4/1～4/2　10時～22時桜まつりのメインとなる会場は、中央公園エリアです。4/1は小中学校吹奏楽部のパレード、4/2はチャリティライブなどのパフォーマンスショーを開催します。周辺に露店が多数出店し、毎年大変な賑わいです。日没後は公園内の桜を照らすライトアップを楽しめます。"
 
     ''' <summary>
     ''' 検証メソッド
@@ -132,7 +132,7 @@ Public Class Verifier3_1_3
             'クイックパーツに選択範囲と同じテキストが入っているか
             Dim DocPartText = DocPartRoot.DocPartBody.InnerText
             ' Exact ordinal comparison: one extra or missing character fails.
-            If Not DocPartText.Equals(InnerText) Then
+            If Not DocPartText.Equals(ExpectedDocPartText) Then
                 Return False
             End If
 

@@ -6,13 +6,13 @@ Imports Zalrovan.Mos.Mos2019.Core
 Public Class Verifier3_3_1
 	Inherits AbstractWordprocessingDocumentVerifier
 
-	Private Const TargetToolbarName As String = "mso:PageSetupDialog"
+	Private Const TargetControlIdQ As String = "mso:PageSetupDialog"
 
 	Protected Overrides Function VerifyInner() As Boolean
 
 		' Work and answer must agree; a missing part and a hidden button both give False, so
 		' those cases count as equal.
-		If GetZoomTwoPages(WorkDocument) <> GetZoomTwoPages(AnswerDocument) Then Return False
+		If GetPageSetupDialogVisible(WorkDocument) <> GetPageSetupDialogVisible(AnswerDocument) Then Return False
 
 		Return True
 	End Function
@@ -21,7 +21,7 @@ Public Class Verifier3_3_1
 	''' Returns the Visible value of the mso:PageSetupDialog clone in the document-specific
 	''' toolbar, or False when any level on the path is absent.
 	''' </summary>
-	Private Function GetZoomTwoPages(document As Mos2019.Core.WordprocessingDocument) As Boolean
+	Private Function GetPageSetupDialogVisible(document As Mos2019.Core.WordprocessingDocument) As Boolean
 
 		'クイックアクセスツールバーに関する情報はQuickAccessToolbarCustomizationsPartに実態がある
 		Dim CustomizationsPart As QuickAccessToolbarCustomizationsPart = document.Document.QuickAccessToolbarCustomizationsPart
@@ -39,12 +39,10 @@ Public Class Verifier3_3_1
 		Dim SpecificQuickAccessToolbarControls As DocumentSpecificQuickAccessToolbarControls = Toolbar.DocumentSpecificQuickAccessToolbarControls
 		If SpecificQuickAccessToolbarControls Is Nothing Then Return False
 
-		Dim Group As IEnumerable(Of QuickAccessToolbarControlClone) = SpecificQuickAccessToolbarControls.Descendants(Of QuickAccessToolbarControlClone)()
-		Dim ToolbarControlPageSetup As QuickAccessToolbarControlClone = Group.Where(Function(c) CStr(c.IdQ) = TargetToolbarName).FirstOrDefault
+		Dim controlClones As IEnumerable(Of QuickAccessToolbarControlClone) = SpecificQuickAccessToolbarControls.Descendants(Of QuickAccessToolbarControlClone)()
+		Dim ToolbarControlPageSetup As QuickAccessToolbarControlClone = controlClones.Where(Function(c) CStr(c.IdQ) = TargetControlIdQ).FirstOrDefault
 		If ToolbarControlPageSetup Is Nothing Then Return False
 
-		Dim NowState As Boolean = ToolbarControlPageSetup.Visible.Value
-
-		Return NowState
+		Return ToolbarControlPageSetup.Visible.Value
 	End Function
 End Class

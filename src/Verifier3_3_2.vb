@@ -17,8 +17,8 @@ Public Class Verifier3_3_2
 
 		'【再現】空白文書では、LatentStylesにexceptionを持つスタイルは無し
 		'【再現】編集制限を設定した時点でlocked="0"のままなのが、Officeの仕様のようだ
-		Dim StylesWork As Styles = CType(WorkDocument.StyleDefinitionsPart, StylesPart).Styles
-		Dim StylesAns As Styles = CType(AnswerDocument.StyleDefinitionsPart, StylesPart).Styles
+		Dim StylesWork As Styles = WorkDocument.StyleDefinitionsPart.Styles
+		Dim StylesAns As Styles = AnswerDocument.StyleDefinitionsPart.Styles
 
 		' A Locked attribute on any latent style exception fails the check, since Word leaves
 		' these unset when restriction is applied.

@@ -13,21 +13,16 @@ Public Class Verifier3_7_2
     Private Const AfterParagraphText2 As String = "●カロリー値"
 
     ''' <inheritdoc />
-    Public Sub New()
-        MyBase.New()
-    End Sub
-
-    ''' <inheritdoc />
     Protected Overrides Function VerifyInner() As Boolean
         Dim workAfterParagraphText As String = ""
         Dim answerAfterParagraphText As String = ""
-        Dim selection As Zalrovan.Mos.Mos2019.Core.TestMode
+        Dim currentMode As TestMode
 
         ' The practice mode picks the heading spelling. Classroom mode uses the text with a space
         ' after the bullet, and every other mode uses the text without it.
-        selection = TestManager.Instance.CurrentTestContent.TestMode
+        currentMode = TestManager.Instance.CurrentTestContent.TestMode
 
-        If selection = Zalrovan.Mos.Mos2019.Core.TestMode.Classroom Then
+        If currentMode = TestMode.Classroom Then
             workAfterParagraphText = AfterParagraphText1
             answerAfterParagraphText = AfterParagraphText1
         Else
@@ -54,7 +49,7 @@ Public Class Verifier3_7_2
         Dim targetObect As EmbeddedObject = targetParagraph.Descendants(Of EmbeddedObject)().LastOrDefault()
         If targetObect Is Nothing Then Return False
 
-        Dim answerEmbedded3 As EmbeddedObject = answerTargetParagraph.Descendants(Of EmbeddedObject).LastOrDefault()
+        Dim answerObject As EmbeddedObject = answerTargetParagraph.Descendants(Of EmbeddedObject).LastOrDefault()
 
         ' objectのLinkTypeの値がSystem.Windows.Forms.DataFormats.EnhancedMetafileでないことを（挿入された図が）
         Dim linkTypeEle As DocumentFormat.OpenXml.Vml.Office.LinkType = targetObect.Descendants(Of DocumentFormat.OpenXml.Vml.Office.LinkType)().LastOrDefault()
@@ -62,39 +57,39 @@ Public Class Verifier3_7_2
         ' compared with the answer.
         If linkTypeEle Is Nothing Then Return False
 
-        Dim linkTypeEle3 As DocumentFormat.OpenXml.Vml.Office.LinkType = answerEmbedded3.Descendants(Of DocumentFormat.OpenXml.Vml.Office.LinkType).LastOrDefault()
+        Dim linkTypeEle3 As DocumentFormat.OpenXml.Vml.Office.LinkType = answerObject.Descendants(Of DocumentFormat.OpenXml.Vml.Office.LinkType).LastOrDefault()
         If linkTypeEle.Equals(System.Windows.Forms.DataFormats.EnhancedMetafile) Then Return False
 
         ' lockedFieldの値が表示されたメタファイルを編集するときは図を編集不可にするにチェック（true）を外す。
         Dim lockFieldEle As LockedField = targetObect.Descendants(Of LockedField).LastOrDefault()
         If lockFieldEle Is Nothing Then Return False
 
-        Dim lockFieldEle3 As LockedField = answerEmbedded3.Descendants(Of LockedField).LastOrDefault()
-        If Not lockFieldEle.Text.Equals(lockFieldEle3.Text) Then Return False
+        Dim answerLockedField As LockedField = answerObject.Descendants(Of LockedField).LastOrDefault()
+        If Not lockFieldEle.Text.Equals(answerLockedField.Text) Then Return False
 
         ' FieldCodesの値を確認
-        Dim drawAspectOleEle As FieldCodes = targetObect.Descendants(Of FieldCodes).LastOrDefault()
-        If drawAspectOleEle Is Nothing Then Return False
+        Dim workFieldCodes As FieldCodes = targetObect.Descendants(Of FieldCodes).LastOrDefault()
+        If workFieldCodes Is Nothing Then Return False
 
-        Dim drawAspectOleEle3 As FieldCodes = answerEmbedded3.Descendants(Of FieldCodes).LastOrDefault()
-        If Not drawAspectOleEle.Text.Equals(drawAspectOleEle3.Text) Then Return False
+        Dim answerFieldCodes As FieldCodes = answerObject.Descendants(Of FieldCodes).LastOrDefault()
+        If Not workFieldCodes.Text.Equals(answerFieldCodes.Text) Then Return False
 
         ' 正答のFormulaとすべて一致
         Dim formulaEles As IEnumerable(Of DocumentFormat.OpenXml.Vml.Formula) = targetObect.Descendants(Of DocumentFormat.OpenXml.Vml.Formula)()
         If formulaEles Is Nothing Then Return False
-        Dim formulaEle3s As IEnumerable(Of DocumentFormat.OpenXml.Vml.Formula) = answerEmbedded3.Descendants(Of DocumentFormat.OpenXml.Vml.Formula)()
+        Dim answerFormulas As IEnumerable(Of DocumentFormat.OpenXml.Vml.Formula) = answerObject.Descendants(Of DocumentFormat.OpenXml.Vml.Formula)()
         ' The formula elements must match the answer in count and then, position by position, in
         ' value.
-        If formulaEles.Count <> formulaEle3s.Count Then Return False
-        For i = 0 To formulaEle3s.Count - 1
-            If Me.IsSameVal_OpenXmlLeafElement(formulaEles.ElementAtOrDefault(i), formulaEle3s.ElementAtOrDefault(i)) = False Then
+        If formulaEles.Count <> answerFormulas.Count Then Return False
+        For i = 0 To answerFormulas.Count - 1
+            If Me.IsSameVal_OpenXmlLeafElement(formulaEles.ElementAtOrDefault(i), answerFormulas.ElementAtOrDefault(i)) = False Then
                 Return False
             End If
         Next
 
         ' DrawAspectの値を確認
         Dim oleEle As OleObject = targetObect.GetFirstChild(Of OleObject)()
-        Dim oleEleAnswer As OleObject = answerEmbedded3.GetFirstChild(Of OleObject)()
+        Dim oleEleAnswer As OleObject = answerObject.GetFirstChild(Of OleObject)()
         If Not OleDrawAspectValues.Content.Equals(oleEle.DrawAspect.Value) Then
             Return False
         End If

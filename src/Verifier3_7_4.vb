@@ -17,10 +17,6 @@ Public Class Verifier3_7_4
             "3つの大きな働き",
             "自分の適量"
         }
-    ''' <inheritdoc />
-    Public Sub New()
-        MyBase.New()
-    End Sub
 
     ''' <inheritdoc />
     Protected Overrides Function VerifyInner() As Boolean
@@ -53,13 +49,13 @@ Public Class Verifier3_7_4
                 ' too.
                 If target.Contains(r.InnerText) Then
                     If r.RunProperties?.RunStyle Is Nothing Then Return False
-                    If (CType(r.RunProperties.RunStyle, String253Type)).Val = TargetStyleId = False Then Return False
+                    If Not (r.RunProperties.RunStyle.Val = TargetStyleId) Then Return False
                 Else
                     ' 検索ボックスで検索した段落とインナーテキストと同じテキストを持っていない場合はRunStyleProperty無視
                     If r.RunProperties IsNot Nothing AndAlso r.RunProperties.RunStyle IsNot Nothing Then
                         ' Runs outside the phrase must not carry the style, so the style may cover
                         ' the phrase only.
-                        If (CType(r.RunProperties.RunStyle, String253Type)).Val = TargetStyleId = True Then
+                        If r.RunProperties.RunStyle.Val = TargetStyleId Then
                             Return False
                         End If
                     End If

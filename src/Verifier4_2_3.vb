@@ -55,7 +55,7 @@ Public Class Verifier4_2_3
         Return sb.ToString()
     End Function
 
-    Protected Function VerifyMdbData(Sql As String, TargetDataText As String) As Boolean
+    Protected Function VerifyMdbData(Sql As String, expectedText As String) As Boolean
         Dim oleDbCn As OleDbConnection = New OleDbConnection
         Dim oleDbCmd As OleDbCommand
         Dim oleDbRead As OleDbDataReader
@@ -82,7 +82,7 @@ Public Class Verifier4_2_3
         End Try
         ' Exact ordinal comparison, so surrounding spaces fail, and so does a NULL field,
         ' which reads as an empty string.
-        If data.Equals(TargetDataText) = False Then Return False
+        If data.Equals(expectedText) = False Then Return False
         Return True
     End Function
 End Class

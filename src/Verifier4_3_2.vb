@@ -86,9 +86,9 @@ Public Class Verifier4_3_2
             Dim answerStyle = AnswerDocument.GetStyleByName(styleName)
             ' The lazy pattern removes each w:date attribute up to its first Z, so revision
             ' timestamps inside the style do not cause a mismatch.
-            Dim answerStyleGetInnerTextNoDate = System.Text.RegularExpressions.Regex.Replace(answerStyle.InnerXml, "w:date=.+?Z", "")
-            Dim workStyleGetInnerTextNoDate = System.Text.RegularExpressions.Regex.Replace(workStyle.InnerXml, "w:date=.+?Z", "")
-            If Not answerStyleGetInnerTextNoDate.Equals(workStyleGetInnerTextNoDate) Then
+            Dim answerStyleXmlWithoutDates = System.Text.RegularExpressions.Regex.Replace(answerStyle.InnerXml, "w:date=.+?Z", "")
+            Dim workStyleXmlWithoutDates = System.Text.RegularExpressions.Regex.Replace(workStyle.InnerXml, "w:date=.+?Z", "")
+            If Not answerStyleXmlWithoutDates.Equals(workStyleXmlWithoutDates) Then
                 Return False
             End If
         Next
@@ -123,11 +123,11 @@ Public Class Verifier4_3_2
         End If
         Dim contentParagraph = textBoxContent.GetFirstChild(Of Paragraph)()
         Dim textBoxParagraphProperties = contentParagraph.ParagraphProperties
-        Dim textBoxRunPParagraphMarkRunProperties = textBoxParagraphProperties?.ParagraphMarkRunProperties
-        Dim textBoxRunPFontSize = textBoxRunPParagraphMarkRunProperties?.GetFirstChild(Of FontSize)()
+        Dim paragraphMarkRunProps = textBoxParagraphProperties?.ParagraphMarkRunProperties
+        Dim paragraphMarkFontSize = paragraphMarkRunProps?.GetFirstChild(Of FontSize)()
         ' FontSize is in half-points, so "28" means 14 pt. It is read from the paragraph mark run
         ' properties of the first text box paragraph.
-        If textBoxRunPFontSize?.Val <> "28" Then
+        If paragraphMarkFontSize?.Val <> "28" Then
             Return False
         End If
 

@@ -24,7 +24,7 @@ Public Class Verifier4_4_5
 
             ' All field codes in the paragraph are joined and spaces removed on both sides, so
             ' spacing differences pass but any extra field code fails.
-            If Not TargetFieldCode.Replace(" ", String.Empty).Equals(GetInsetText(para).Replace(" ", String.Empty)) Then
+            If Not TargetFieldCode.Replace(" ", String.Empty).Equals(GetFieldCodeText(para).Replace(" ", String.Empty)) Then
                 Return False
             End If
 
@@ -33,11 +33,11 @@ Public Class Verifier4_4_5
         Return True
     End Function
 
-    Private Function GetInsetText(ByVal paragraph As Paragraph) As String
-        Dim ins As New StringBuilder()
+    Private Function GetFieldCodeText(ByVal paragraph As Paragraph) As String
+        Dim fieldCodes As New StringBuilder()
         For Each fc As FieldCode In paragraph.Descendants(Of FieldCode)()
-            ins.Append(fc.InnerText)
+            fieldCodes.Append(fc.InnerText)
         Next
-        Return ins.ToString()
+        Return fieldCodes.ToString()
     End Function
 End Class

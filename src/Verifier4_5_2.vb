@@ -46,10 +46,10 @@ Public Class Verifier4_5_2
         If Not IsSameVal_OpenXmlSimpleType(wSimpleField.Instruction, aSimpleField.Instruction, Nothing) Then Return False
 
         '文字
-        Dim wtText As Run = wPara.Descendants(Of Run)().LastOrDefault
+        Dim wLastRun As Run = wPara.Descendants(Of Run)().LastOrDefault
         ' Only the last run of the caption is compared, and it must equal AnswerText exactly.
         ' The run holding the field number is not part of this check.
-        If wtText.InnerText.Equals(AnswerText) = False Then Return False
+        If wLastRun.InnerText.Equals(AnswerText) = False Then Return False
 
         Dim wPPro As ParagraphProperties = wPara.ParagraphProperties
         If wPPro Is Nothing Then Return False

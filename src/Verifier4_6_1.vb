@@ -11,7 +11,7 @@ Public Class Verifier4_6_1
     Protected Overrides Function VerifyInner() As Boolean
 
         ' The value is read from Word's registry settings, not from the document.
-        Dim AutosaveInterval As Zalrovan.Mos.Mos2019.Core.RegistoryInfo(Of Integer) = WordRegistry(Of Integer).AutosaveInterval.GetRegistoryInfo
+        Dim AutosaveInterval As RegistoryInfo(Of Integer) = WordRegistry(Of Integer).AutosaveInterval.GetRegistoryInfo
 
         ' Only an interval of exactly 20 passes.
         If AutosaveInterval.Value <> 20 Then

@@ -147,18 +147,18 @@ Public Class Verifier5_3_2
         Dim VbaSuppData As Office.Word.VbaSuppData = WorkDocument.Document.MainDocumentPart.VbaProjectPart?.VbaDataPart?.VbaSuppData
         If VbaSuppData Is Nothing Then Return False
         Dim VBAWarningsInfo As RegistoryInfo(Of Integer) = WordRegistry(Of Integer).VBAWarnings.GetRegistoryInfo()
-        Dim mcdCount As Integer = 0
-        Dim mc3CapFlg As Boolean = False
-        ' After the first pass mcdCount stays at 1. The loop passes if the first macro matches
+        Dim macroIndex As Integer = 0
+        Dim macroFound As Boolean = False
+        ' After the first pass macroIndex stays at 1. The loop passes if the first macro matches
         ' MacroNames(0) or any later macro matches MacroNames(1). With no macros recorded, it
         ' fails.
         For Each mcd As Office.Word.Mcd In VbaSuppData.Mcds
-            If MacroNames(mcdCount).Equals(mcd.MacroName.Value) Then
-                mc3CapFlg = True
+            If MacroNames(macroIndex).Equals(mcd.MacroName.Value) Then
+                macroFound = True
             End If
-            mcdCount = 1
+            macroIndex = 1
         Next
-        If Not mc3CapFlg Then Return False
+        If Not macroFound Then Return False
 
         Return True
     End Function
