@@ -13,10 +13,10 @@ Public Class SettingsWorker3_5_1
 	Protected Overrides Sub BackupSettingsInner(ByVal mode As AbstractSettingsWorker.RestoreMode)
 
 		Dim autoSaveIntervalInfo As RegistoryInfo(Of Integer) = WordRegistry(Of Integer).AutosaveInterval.GetRegistoryInfo
-		Dim unsaveDocuments As RegistoryInfo(Of Integer) = WordRegistry(Of Integer).KeepUnsavedChanges.GetRegistoryInfo
+		Dim keepUnsavedChangesInfo As RegistoryInfo(Of Integer) = WordRegistry(Of Integer).KeepUnsavedChanges.GetRegistoryInfo
 		' Held in memory only, so a restart loses the backup.
 		Dim settingValues As New Values With {.AutosaveInterval = autoSaveIntervalInfo.Value, _
-									   .KeepUnsavedChanges = unsaveDocuments.Value}
+									   .KeepUnsavedChanges = keepUnsavedChangesInfo.Value}
 
 		Select Case mode
 			Case AbstractSettingsWorker.RestoreMode.User

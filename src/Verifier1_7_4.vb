@@ -20,32 +20,32 @@ Public Class Verifier1_7_4
         ' body, looked up by its relationship id.
         Dim headerElement = GetHeader(WorkDocument, headerRef?.Id.Value)
         ' Only the first block-level content control directly under the header is inspected.
-        Dim sdtBlocks = headerElement?.Elements(Of SdtBlock)().FirstOrDefault()
-        Dim sdtProps = sdtBlocks?.SdtProperties
+        Dim headerSdtBlock = headerElement?.Elements(Of SdtBlock)().FirstOrDefault()
+        Dim sdtProps = headerSdtBlock?.SdtProperties
         Dim dropDownList = sdtProps?.Elements(Of SdtContentDropDownList)().FirstOrDefault()
 
         ' Count() counts the list items here, so exactly three choices are required.
         If dropDownList Is Nothing OrElse dropDownList.Count() <> 3 Then Return False
 
         Dim i As Integer = 0
-        For Each elementList As ListItem In dropDownList
+        For Each item As ListItem In dropDownList
 
             ' i is the item's position, so the order must be placeholder, 発表用, 配布資料, and swapped
             ' items fail.
             Select Case i
                 Case 0
                     ' 最初の項目の値が「アイテムを選択してください。」か確認する。
-                    If elementList.DisplayText IsNot Nothing Then Exit Select
+                    If item.DisplayText IsNot Nothing Then Exit Select
                     ' The placeholder item is matched on its value only.
-                    If CStr(elementList.Value) <> "アイテムを選択してください。" Then Return False
+                    If CStr(item.Value) <> "アイテムを選択してください。" Then Return False
                 Case 1
                     ' 次の項目の表示名と値が「発表用」か確認する。
-                    If CStr(elementList.DisplayText) <> "発表用" OrElse CStr(elementList.Value) <> "発表用" Then
+                    If CStr(item.DisplayText) <> "発表用" OrElse CStr(item.Value) <> "発表用" Then
                         Return False
                     End If
                 Case 2
                     ' 次の項目の表示名と値が「配布資料」か確認する。
-                    If CStr(elementList.DisplayText) <> "配布資料" OrElse CStr(elementList.Value) <> "配布資料" Then
+                    If CStr(item.DisplayText) <> "配布資料" OrElse CStr(item.Value) <> "配布資料" Then
                         Return False
                     End If
             End Select

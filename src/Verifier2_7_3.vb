@@ -110,18 +110,18 @@ Public Class Verifier2_7_3
         Dim macroNamesAndBody As Dictionary(Of String, String) = LastStatus.MacroNamesAndBody
         ' The body is split on CRLF only. Lines joined by a bare LF stay as one element and make
         ' the line count differ.
-        Dim ary = If(macroNamesAndBody.ContainsKey(MacroName), Split(macroNamesAndBody.Item(MacroName), vbCrLf), Nothing)
+        Dim lines = If(macroNamesAndBody.ContainsKey(MacroName), Split(macroNamesAndBody.Item(MacroName), vbCrLf), Nothing)
 
         '空要素を省いた配列を取得する
-        If ary Is Nothing Then
+        If lines Is Nothing Then
             Return False
         End If
         ' Empty lines are removed so that blank lines do not affect the comparison. Lines holding
         ' only spaces are kept and must match exactly.
-        ary = ArrayDeleteBlank(ary)
+        lines = ArrayDeleteBlank(lines)
 
         '現在のマクロ内のコード行数と比較元のコード行数を比較
-        If ary.Count <> AnswerMacroCode.Count Then
+        If lines.Count <> AnswerMacroCode.Count Then
             Return False
         End If
 
@@ -129,7 +129,7 @@ Public Class Verifier2_7_3
         For index As Integer = 0 To AnswerMacroCode.Count - 1
             ' The comparison is exact and ordinal, including the leading four-space indentation
             ' per level, so reindented or re-cased code fails.
-            If Not AnswerMacroCode(index).Equals(ary(index)) Then
+            If Not AnswerMacroCode(index).Equals(lines(index)) Then
                 Return False
             End If
         Next
@@ -139,7 +139,7 @@ Public Class Verifier2_7_3
 
     '配列から空要素を省く
     Private Function ArrayDeleteBlank(arr() As String) As String()
-        Dim newInt As Long
+        Dim count As Long
         ' The buffer is sized to hold every input line and is trimmed by ReDim Preserve
         ' afterwards. For example, {"Sub x()", "", "End Sub"} gives 2 elements. If every line is
         ' blank, the upper bound becomes -1 and an empty array is returned.
@@ -147,13 +147,13 @@ Public Class Verifier2_7_3
 
         For Each v In arr
             If Not v = "" Then
-                newArr(newInt) = v
-                newInt = newInt + 1
+                newArr(count) = v
+                count = count + 1
             End If
         Next
 
         '配列を詰める
-        ReDim Preserve newArr(newInt - 1)
+        ReDim Preserve newArr(count - 1)
 
         Return newArr
     End Function
@@ -162,14 +162,14 @@ Public Class Verifier2_7_3
         ' Each index counts only direct paragraphs of the body, so a target inside a table is not
         ' located by position.
         Dim nthWorkParagraph As Paragraph = WorkDocument.GetParagraph(targetText, True, True, True)
-        Dim nthWorkBody As Integer = WorkDocument.Body.Elements(Of Paragraph).IndexOf(nthWorkParagraph)
+        Dim workIndex As Integer = WorkDocument.Body.Elements(Of Paragraph).IndexOf(nthWorkParagraph)
         Dim nthAnswerParagraph As Paragraph = AnswerDocument.GetParagraph(targetText, True, True, True)
-        Dim nthAnswerBody As Integer = AnswerDocument.Body.Elements(Of Paragraph).IndexOf(nthAnswerParagraph)
+        Dim answerIndex As Integer = AnswerDocument.Body.Elements(Of Paragraph).IndexOf(nthAnswerParagraph)
         ' Offsets -1 and 0 compare the paragraph just before the target and the target itself. The
         ' target must therefore not be the first body paragraph.
         For offset As Integer = -1 To 0 Step 1
-            Dim workPara As Paragraph = WorkDocument.Body.Elements(Of Paragraph).ElementAt(nthWorkBody + offset)
-            Dim answerPara As Paragraph = AnswerDocument.Body.Elements(Of Paragraph).ElementAt(nthAnswerBody + offset)
+            Dim workPara As Paragraph = WorkDocument.Body.Elements(Of Paragraph).ElementAt(workIndex + offset)
+            Dim answerPara As Paragraph = AnswerDocument.Body.Elements(Of Paragraph).ElementAt(answerIndex + offset)
 
             Dim workRuns As IEnumerable(Of Run) = workPara.Elements(Of Run)
             Dim answerRuns As IEnumerable(Of Run) = answerPara.Elements(Of Run)

@@ -17,14 +17,14 @@ Public Class Verifier2_7_4
     Protected Overrides Function VerifyInner() As Boolean
         ' The field is read from the footer linked by the first footer reference of the first
         ' SectionProperties in the body.
-        Dim hRef As FooterReference = WorkDocument.Body.Descendants(Of SectionProperties).FirstOrDefault.Elements(Of FooterReference).FirstOrDefault
-        If hRef Is Nothing Then Return False
+        Dim footerRef As FooterReference = WorkDocument.Body.Descendants(Of SectionProperties).FirstOrDefault.Elements(Of FooterReference).FirstOrDefault
+        If footerRef Is Nothing Then Return False
         '文書の指定されたIDのフッターを取得
-        Dim header As Footer = GetFooter(WorkDocument, hRef.Id.Value)
+        Dim footer As Footer = GetFooter(WorkDocument, footerRef.Id.Value)
 
-        Dim wordField As SimpleField = header.Elements(Of Paragraph).FirstOrDefault.Elements(Of SimpleField).FirstOrDefault
+        Dim wordField As SimpleField = footer.Elements(Of Paragraph).FirstOrDefault.Elements(Of SimpleField).FirstOrDefault
 
-        Dim paragraph As Paragraph = header.Elements(Of Paragraph).FirstOrDefault
+        Dim paragraph As Paragraph = footer.Elements(Of Paragraph).FirstOrDefault
 
         'Run要素の場合
         Dim simpleField As SimpleField = paragraph.Descendants(Of SimpleField).FirstOrDefault

@@ -36,18 +36,18 @@ Public Class Verifier3_1_4
             Return False
         End If
 
-        Dim Paragraphs As Paragraph = WorkDocument.GetParagraph(TargetText, True, False, True)
-        If Paragraphs Is Nothing Then
+        Dim targetParagraph As Paragraph = WorkDocument.GetParagraph(TargetText, True, False, True)
+        If targetParagraph Is Nothing Then
             Return False
         End If
 
-        Dim RunssWork As IEnumerable(Of Run) = GetRuns(Paragraphs, TargetText)
+        Dim WorkRuns As IEnumerable(Of Run) = GetRuns(targetParagraph, TargetText)
 
-        If RunssWork Is Nothing Then
+        If WorkRuns Is Nothing Then
             Return False
         End If
 
-        Dim TextWork = GetRunsText(RunssWork)
+        Dim TextWork = GetRunsText(WorkRuns)
 
         If Not TextWork.Equals(AnswerText) Then
             Return False
@@ -94,10 +94,8 @@ Public Class Verifier3_1_4
         Text_Search_Run = paragraph.Elements(Of Run).Where(Function(r) r.Elements(Of Text).FirstOrDefault IsNot Nothing AndAlso TargetRunText.Equals(r.Elements(Of Text).FirstOrDefault.Text)).FirstOrDefault
         Text_Search_Index = Runs.IndexOf(Text_Search_Run)
 
-        Dim Runs_Retake As IEnumerable(Of Run)          'フィールドの開始と終了の間にあるRunを選択
-        Runs_Retake = Runs.Where(Function(r) FieldChar_First_Index < Runs.IndexOf(r) AndAlso Runs.IndexOf(r) < FieldChar_Last_Index AndAlso FieldChar_Last_Index < Text_Search_Index)
-
-        Return Runs_Retake
+        'フィールドの開始と終了の間にあるRunを選択
+        Return Runs.Where(Function(r) FieldChar_First_Index < Runs.IndexOf(r) AndAlso Runs.IndexOf(r) < FieldChar_Last_Index AndAlso FieldChar_Last_Index < Text_Search_Index)
 
     End Function
 

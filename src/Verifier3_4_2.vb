@@ -85,7 +85,7 @@ If MacroArray.Count <> AnswerMacroCode.Count Then Return False
 For index As Integer = 0 To AnswerMacroCode.Count - 1
 
 '「'」から始まる行は、環境に依存して残ったりしないことが分かっている
-If AnswerMacroCode(index).ToString.StartsWith("'") Then
+If AnswerMacroCode(index).StartsWith("'") Then
 	Continue For
 End If
 

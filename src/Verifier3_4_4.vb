@@ -31,11 +31,11 @@ Public Class Verifier3_4_4
         Dim answerDocumentProtection = Me.AnswerDocument.Settings.DocumentProtection
 
         '作業中のスタイル定義部分をチェック
-        Dim workStyle = Me.WorkDocument.StyleDefinitionsPart.Styles
-        Dim answerStyle = Me.AnswerDocument.StyleDefinitionsPart.Styles
+        Dim workStyles = Me.WorkDocument.StyleDefinitionsPart.Styles
+        Dim answerStyles = Me.AnswerDocument.StyleDefinitionsPart.Styles
 
-        Dim workLatentStyleExceptionInfos = workStyle.LatentStyles.Descendants(Of LatentStyleExceptionInfo)()
-        Dim answerLatentStyleExceptionInfos = answerStyle.LatentStyles.Descendants(Of LatentStyleExceptionInfo)()
+        Dim workLatentStyleExceptionInfos = workStyles.LatentStyles.Descendants(Of LatentStyleExceptionInfo)()
+        Dim answerLatentStyleExceptionInfos = answerStyles.LatentStyles.Descendants(Of LatentStyleExceptionInfo)()
 
         'リッチテキスト書式のスタイル一覧は選択不可にする
         For index = 0 To workLatentStyleExceptionInfos.Count - 1 Step 1
@@ -117,19 +117,19 @@ Public Class Verifier3_4_4
         End If
 
         '対象段落の取得
-        Dim workParagraphs = Me.WorkDocument.GetParagraph(TargetText, True, False, True)
+        Dim workParagraph = Me.WorkDocument.GetParagraph(TargetText, True, False, True)
         ' Nothing found means the target paragraph text has been removed or changed.
-        If (workParagraphs Is Nothing) Then
+        If (workParagraph Is Nothing) Then
             Return False
         End If
-        Dim answerParagraphs = Me.AnswerDocument.GetParagraph(TargetText, True, False, True)
+        Dim answerParagraph = Me.AnswerDocument.GetParagraph(TargetText, True, False, True)
 
         'フォントサイズ
-        Dim workRuns = workParagraphs.Elements(Of Run)()
+        Dim workRuns = workParagraph.Elements(Of Run)()
         If (workRuns Is Nothing) Then
             Return False
         End If
-        Dim answerRuns = answerParagraphs.Elements(Of Run)()
+        Dim answerRuns = answerParagraph.Elements(Of Run)()
         ' Runs are paired by position, so the text must be split into the same number of runs as
         ' in the answer, not merely show the same text.
         If (workRuns.Count <> answerRuns.Count()) Then

@@ -18,10 +18,10 @@ Public Class Verifier3_5_1
     Protected Overrides Function VerifyInner() As Boolean
 
         '保存しないで終了する場合に最後に自動保存された版を残す設定がオフであること
-        Dim workUndoValue = WordRegistry(Of Int32).KeepUnsavedChanges.GetRegistoryInfo()
+        Dim keepUnsavedChangesInfo = WordRegistry(Of Int32).KeepUnsavedChanges.GetRegistoryInfo()
 
         ' Any nonzero registry value counts as the setting being on.
-        If (Not workUndoValue.Value = 0) Then
+        If (Not keepUnsavedChangesInfo.Value = 0) Then
             Return False
         End If
 

@@ -27,14 +27,14 @@ Public Class Verifier3_5_2
     Protected Overrides Function VerifyInner() As Boolean
 
         '既定の書式を取得
-        Dim workStyleDoc = Me.WorkDocument.Document.MainDocumentPart.StyleDefinitionsPart.Styles
+        Dim workStyles = Me.WorkDocument.Document.MainDocumentPart.StyleDefinitionsPart.Styles
 
-        Dim workDoc = workStyleDoc.DocDefaults
-        Dim workRunD = workDoc.RunPropertiesDefault
-        If (workRunD Is Nothing) Then
+        Dim workDocDefaults = workStyles.DocDefaults
+        Dim workRunPropertiesDefault = workDocDefaults.RunPropertiesDefault
+        If (workRunPropertiesDefault Is Nothing) Then
             Return False
         End If
-        Dim workRunBaseStyle = workRunD.RunPropertiesBaseStyle
+        Dim workRunBaseStyle = workRunPropertiesDefault.RunPropertiesBaseStyle
 
         ' A missing East Asian default font means the document was built on a different template.
         If (workRunBaseStyle.RunFonts.EastAsia Is Nothing) Then
@@ -42,10 +42,10 @@ Public Class Verifier3_5_2
             Return False
         End If
 
-        Dim answerStyleDoc = Me.AnswerDocument.Document.MainDocumentPart.StyleDefinitionsPart.Styles
-        Dim answerDoc = answerStyleDoc.DocDefaults
-        Dim answerRunD = answerDoc.RunPropertiesDefault
-        Dim answerRunBaseStyle = answerRunD.RunPropertiesBaseStyle
+        Dim answerStyles = Me.AnswerDocument.Document.MainDocumentPart.StyleDefinitionsPart.Styles
+        Dim answerDocDefaults = answerStyles.DocDefaults
+        Dim answerRunPropertiesDefault = answerDocDefaults.RunPropertiesDefault
+        Dim answerRunBaseStyle = answerRunPropertiesDefault.RunPropertiesBaseStyle
 
         '念のためチェック
         If (Not Me.IsSameVal_OpenXmlSimpleType(workRunBaseStyle.RunFonts.EastAsia, answerRunBaseStyle.RunFonts.EastAsia, Nothing)) Then
@@ -110,9 +110,9 @@ Public Class Verifier3_5_2
 
         ' A run with its own font size overrides the new default and fails, even if the value is
         ' the same.
-        For Each runObj In workRunList
-            If (runObj.RunProperties IsNot Nothing) Then
-                If (runObj.RunProperties.FontSize IsNot Nothing) Then
+        For Each run In workRunList
+            If (run.RunProperties IsNot Nothing) Then
+                If (run.RunProperties.FontSize IsNot Nothing) Then
                     '個別にフォントサイズが設定されていた場合
                     Return False
                 End If

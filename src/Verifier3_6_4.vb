@@ -17,11 +17,6 @@ Public Class Verifier3_6_4
     Private Const CategoryName As String = "情報"
 
     ''' <inheritdoc />
-    Public Sub New()
-        MyBase.New()
-    End Sub
-
-    ''' <inheritdoc />
     Protected Overrides Function VerifyInner() As Boolean
 
         ' The template is read from the user's Documents folder, not from the learner's work
@@ -65,12 +60,12 @@ Public Class Verifier3_6_4
             End If
 
             ' カテゴリ名称とギャラリー調査
-            Dim part As DocPartProperties = targetName.Ancestors(Of DocPartProperties).FirstOrDefault()
-            If part Is Nothing Then
+            Dim partProperties As DocPartProperties = targetName.Ancestors(Of DocPartProperties).FirstOrDefault()
+            If partProperties Is Nothing Then
                 Return False
             End If
 
-            Dim category As Category = part.Category
+            Dim category As Category = partProperties.Category
             If category Is Nothing Then
                 Return False
             End If

@@ -82,11 +82,11 @@ Public Class Verifier4_1_2
     ''' ドキュメントノードからInstrTextを取得する
     ''' </summary>
     Private Function GetCombinedInstrText(ByVal rootNode As OpenXmlElement) As String
-        Dim instrText = rootNode.Descendants(Of FieldCode)()
+        Dim fieldCodes = rootNode.Descendants(Of FieldCode)()
 
         Dim builder As New StringBuilder()
 
-        For Each instr As FieldCode In instrText
+        For Each instr As FieldCode In fieldCodes
             If Not instr.InnerText.Contains("PAGEREF") Then builder.Append(instr.InnerText)
         Next
 
@@ -102,8 +102,7 @@ Public Class Verifier4_1_2
 
         Dim result As New List(Of Paragraph)
 
-        Dim currentParagraph = startParagraph
-        currentParagraph = currentParagraph.NextSibling(Of Paragraph)
+        Dim currentParagraph = startParagraph.NextSibling(Of Paragraph)
 
         ' A paragraph whose first FieldChar is Begin or Separate does not stop the loop. Only
         ' End does.

@@ -72,26 +72,26 @@ Public Class Verifier4_5_4
 
     Private Function GetRuns(ByVal paragraph As Paragraph) As IEnumerable(Of Run)
         Dim runs As IEnumerable(Of Run) = paragraph.Descendants(Of Run)
-        Dim charstart As Run = paragraph.Descendants(Of Run).FirstOrDefault(Function(r) Not r.Descendants(Of FieldChar).FirstOrDefault Is Nothing _
+        Dim beginRun As Run = paragraph.Descendants(Of Run).FirstOrDefault(Function(r) Not r.Descendants(Of FieldChar).FirstOrDefault Is Nothing _
                                                                AndAlso r.Descendants(Of FieldChar).FirstOrDefault.FieldCharType.Value = FieldCharValues.Begin)
 
-        If charstart Is Nothing Then
+        If beginRun Is Nothing Then
             ' The result is Nothing when the paragraph has no field begin character.
             Return Nothing
         End If
         ' Minus two keeps the run just before the field begin. For example, begin at 3 and end
         ' at 8 gives runs 2 to 7, with the end run left out.
-        Dim startindex As Integer = runs.IndexOf(charstart) - 2
+        Dim startindex As Integer = runs.IndexOf(beginRun) - 2
 
 
-        Dim charEnd As Run = paragraph.Descendants(Of Run).LastOrDefault(Function(r) Not r.Descendants(Of FieldChar).FirstOrDefault Is Nothing _
+        Dim endRun As Run = paragraph.Descendants(Of Run).LastOrDefault(Function(r) Not r.Descendants(Of FieldChar).FirstOrDefault Is Nothing _
                                                                                      AndAlso r.Descendants(Of FieldChar).FirstOrDefault.FieldCharType.Value = FieldCharValues.End)
 
-        If charEnd Is Nothing Then
+        If endRun Is Nothing Then
             Return Nothing
         End If
 
-        Dim EndIndex As Integer = runs.IndexOf(charEnd)
+        Dim EndIndex As Integer = runs.IndexOf(endRun)
 
 
         ' This is a lazy query, so it is evaluated again each time Runs is enumerated.
@@ -99,17 +99,17 @@ Public Class Verifier4_5_4
     End Function
 
     Private Function GetRunsText(ByVal Runs As IEnumerable(Of Run)) As String
-        Dim rtn As StringBuilder = New StringBuilder
+        Dim builder As StringBuilder = New StringBuilder
 
         For Each r As Run In Runs
             Dim rText As String = r.InnerText
 
             If Not rText Is Nothing Then
-                rtn.Append(rText)
+                builder.Append(rText)
             End If
         Next
 
-        Return rtn.ToString
+        Return builder.ToString
 
     End Function
 
@@ -118,17 +118,17 @@ Public Class Verifier4_5_4
     ''' returns the run count minus one.
     ''' </summary>
     Private Function GetRunTextIndex(ByVal Runs As IEnumerable(Of Run), ByVal TargetText As String) As Integer
-        Dim rtn As Integer = -1
+        Dim index As Integer = -1
 
         For Each r As Run In Runs
             If r.InnerText.Contains(TargetText) Then
                 Exit For
             End If
 
-            rtn = rtn + 1
+            index = index + 1
         Next
 
-        Return rtn
+        Return index
 
     End Function
 

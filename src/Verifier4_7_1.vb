@@ -8,13 +8,13 @@ Imports DocumentFormat.OpenXml.Packaging
 Public Class Verifier4_7_1
     Inherits AbstractWordprocessingDocumentVerifier
 
-    Private Const TextText As String = "サブタイトル"
+    Private Const TargetText As String = "サブタイトル"
 
 
     Protected Overrides Function VerifyInner() As Boolean
 
         ' The control is looked for inside the paragraph that contains the subtitle text.
-        Dim SdtPara As Paragraph = Me.WorkDocument.GetParagraph(TextText, True, False, True)
+        Dim SdtPara As Paragraph = Me.WorkDocument.GetParagraph(TargetText, True, False, True)
 
         If SdtPara Is Nothing Then
             Return False

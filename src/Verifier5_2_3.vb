@@ -67,26 +67,26 @@ Public Class Verifier5_2_3
             Dim Work_parapromark As ParagraphMarkRunProperties = workPhraPro.ParagraphMarkRunProperties
 
             'ボールドチェック（ない）
-            Dim bold_4 As Bold = Work_parapromark.Descendants(Of Bold).FirstOrDefault
-            Dim boldcx_4 As BoldComplexScript = Work_parapromark.Descendants(Of BoldComplexScript).FirstOrDefault
+            Dim workBold As Bold = Work_parapromark.Descendants(Of Bold).FirstOrDefault
+            Dim workBoldCs As BoldComplexScript = Work_parapromark.Descendants(Of BoldComplexScript).FirstOrDefault
             ' Formatting is read from each paragraph mark's run properties, by presence only. Bold
             ' or complex-script bold fails, caps is required and small caps is forbidden.
-            If bold_4 IsNot Nothing Then Return False
-            If boldcx_4 IsNot Nothing Then Return False
+            If workBold IsNot Nothing Then Return False
+            If workBoldCs IsNot Nothing Then Return False
 
             'Caps(ある）
-            Dim caps_4 As Caps = Work_parapromark.Descendants(Of Caps).FirstOrDefault
-            Dim smcaps_4 As SmallCaps = Work_parapromark.Descendants(Of SmallCaps).FirstOrDefault
+            Dim workCaps As Caps = Work_parapromark.Descendants(Of Caps).FirstOrDefault
+            Dim workSmallCaps As SmallCaps = Work_parapromark.Descendants(Of SmallCaps).FirstOrDefault
 
-            If caps_4 Is Nothing Then Return False
-            If smcaps_4 IsNot Nothing Then Return False
+            If workCaps Is Nothing Then Return False
+            If workSmallCaps IsNot Nothing Then Return False
 
             'Fontsizeはok
-            Dim fontsize_4 As FontSize = Work_parapromark.Descendants(Of FontSize).FirstOrDefault
+            Dim workFontSize As FontSize = Work_parapromark.Descendants(Of FontSize).FirstOrDefault
 
             ' FontSize is in half-points, so "21" is 10.5 pt. The value is fixed here rather than
             ' taken from the answer.
-            If fontsize_4.Val.Value <> "21" Then
+            If workFontSize.Val.Value <> "21" Then
                 Return False
             End If
 
@@ -123,16 +123,16 @@ Public Class Verifier5_2_3
     ''' </summary>
     Private Function GetMokujiParagraphs_nomal(startParagraph As Paragraph) As IEnumerable(Of Paragraph)
 
-        Dim r As New List(Of Paragraph)()
-        Dim Paragraph As Paragraph = startParagraph
+        Dim result As New List(Of Paragraph)()
+        Dim current As Paragraph = startParagraph
 
         'HYPERLINKがあるパラグラフがなくなるまで行う
-        While (Paragraph.GetFirstChild(Of Hyperlink)() IsNot Nothing)
-            r.Add(Paragraph)
-            Paragraph = Paragraph.NextSibling(Of Paragraph)()
+        While (current.GetFirstChild(Of Hyperlink)() IsNot Nothing)
+            result.Add(current)
+            current = current.NextSibling(Of Paragraph)()
         End While
 
-        Return r
+        Return result
     End Function
 
     ''' <summary>
@@ -140,16 +140,16 @@ Public Class Verifier5_2_3
     ''' </summary>
     Private Function GetMokujiParagraphs_DoNotTrack(startParagraph As Paragraph) As IEnumerable(Of Paragraph)
 
-        Dim r As New List(Of Paragraph)()
-        Dim Paragraph As Paragraph = startParagraph
+        Dim result As New List(Of Paragraph)()
+        Dim current As Paragraph = startParagraph
 
         'HYPERLINKがあるパラグラフがなくなるまで行う
-        While (Paragraph.InnerText.Contains("HYPERLINK \l "))
-            r.Add(Paragraph)
-            Paragraph = Paragraph.NextSibling(Of Paragraph)()
+        While (current.InnerText.Contains("HYPERLINK \l "))
+            result.Add(current)
+            current = current.NextSibling(Of Paragraph)()
         End While
 
-        Return r
+        Return result
     End Function
 
     Private Function IsSameTabs(work As Tabs, answer As Tabs) As Boolean

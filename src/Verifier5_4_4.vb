@@ -35,36 +35,36 @@ Public Class Verifier5_4_4
     Protected Overrides Function VerifyInner() As Boolean
 
         '作業フォルダの対象段落を抽出
-        Dim nextParagraph1 = Me.WorkDocument.GetParagraph(TargetNextText, True, False, True).NextSibling(Of Paragraph)
-        If nextParagraph1 Is Nothing Then Return False
+        Dim workNextParagraph = Me.WorkDocument.GetParagraph(TargetNextText, True, False, True).NextSibling(Of Paragraph)
+        If workNextParagraph Is Nothing Then Return False
 
         '解答フォルダの対象段落を抽出
-        Dim nextParagraph2 = Me.AnswerDocument.GetParagraph(TargetNextText, True, False, True).NextSibling(Of Paragraph)
+        Dim answerNextParagraph = Me.AnswerDocument.GetParagraph(TargetNextText, True, False, True).NextSibling(Of Paragraph)
 
 
         '図形描画の検証（作業フォルダ・解答フォルダ）
-        Dim TargetDrawing1 = nextParagraph1.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault
-        Dim TargetDrawing2 = nextParagraph2.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault
-        If TargetDrawing1 Is Nothing Then Return False
+        Dim workDrawing = workNextParagraph.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault
+        Dim answerDrawing = answerNextParagraph.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault
+        If workDrawing Is Nothing Then Return False
 
         '図のパラグラフを順検索し、対象テキストの検索
-        Dim grabTargetParagraph1 = TargetDrawing1.Descendants(Of Paragraph).FirstOrDefault
-        Dim grabTargetParagraph2 = TargetDrawing2.Descendants(Of Paragraph).FirstOrDefault
+        Dim workCaptionParagraph = workDrawing.Descendants(Of Paragraph).FirstOrDefault
+        Dim answerCaptionParagraph = answerDrawing.Descendants(Of Paragraph).FirstOrDefault
 
-        If grabTargetParagraph1 Is Nothing Then Return False
+        If workCaptionParagraph Is Nothing Then Return False
 
         '段落内テキストの比較
-        If TargetText.Contains(grabTargetParagraph1.InnerText) = False Then Return False
+        If TargetText.Contains(workCaptionParagraph.InnerText) = False Then Return False
 
 
         '図の垂直ポジション比較（作業と解答）
-        Dim TargetVerticalPosition1 = TargetDrawing1.Descendants(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.VerticalPosition).FirstOrDefault
+        Dim workVerticalPosition = workDrawing.Descendants(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.VerticalPosition).FirstOrDefault
         ' Offsets are compared as raw text in EMUs, so the picture must sit at exactly the
         ' answer's position.
-        Dim TargetVerticalPosition2 = TargetDrawing2.Descendants(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.VerticalPosition).FirstOrDefault
+        Dim answerVerticalPosition = answerDrawing.Descendants(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.VerticalPosition).FirstOrDefault
 
         'オフセット値の比較
-        If TargetVerticalPosition2.PositionOffset.InnerText.Equals(TargetVerticalPosition1?.PositionOffset?.InnerText) = False Then Return False
+        If answerVerticalPosition.PositionOffset.InnerText.Equals(workVerticalPosition?.PositionOffset?.InnerText) = False Then Return False
 
 
         '全ての品質基準が合格なので結果Trueを返す
@@ -85,9 +85,9 @@ Public Class Verifier5_4_4
         Dim foundDrawing As DocumentFormat.OpenXml.Wordprocessing.Drawing = Nothing
 
         '全てのドキュメント内の図形を列挙する
-        For Each chart In document.Body.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)
+        For Each drawing In document.Body.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)
 
-            Dim docProps = chart.Descendants(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.DocProperties).FirstOrDefault
+            Dim docProps = drawing.Descendants(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.DocProperties).FirstOrDefault
 
             ' Drawings without a docPr element can never match and are skipped.
             If docProps Is Nothing Then Continue For
@@ -95,7 +95,7 @@ Public Class Verifier5_4_4
             ' String.Equals is ordinal and case-sensitive, so the name must match exactly.
             If name.Equals(CStr(docProps.Name)) Then
                 '一致する場合、該当の図形を対象とする
-                foundDrawing = chart
+                foundDrawing = drawing
                 Exit For
             End If
 

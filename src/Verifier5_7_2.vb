@@ -35,15 +35,15 @@ Public Class Verifier5_7_2
             tDocPartName.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.DocPartProperties).FirstOrDefault
             If tDocPartProperties Is Nothing Then Return False
             'ギャラリーはユーザー設定の透かし
-            Dim daCategory As DocumentFormat.OpenXml.Wordprocessing.Category = tDocPartProperties.Category
+            Dim category As DocumentFormat.OpenXml.Wordprocessing.Category = tDocPartProperties.Category
             ' A missing Category, Gallery or Val raises NullReferenceException rather than
             ' returning False.
-            If Not daCategory.Gallery.Val.Value.Equals(DocumentFormat.OpenXml.Wordprocessing.DocPartGalleryValues.CustomWatermark) Then Return False
+            If Not category.Gallery.Val.Value.Equals(DocumentFormat.OpenXml.Wordprocessing.DocPartGalleryValues.CustomWatermark) Then Return False
             'ページ
-            Dim daBehavior As DocumentFormat.OpenXml.Wordprocessing.Behavior = tDocPartProperties.Behaviors. _
+            Dim behavior As DocumentFormat.OpenXml.Wordprocessing.Behavior = tDocPartProperties.Behaviors. _
                 Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Behavior).FirstOrDefault()
             ' Only the first behavior is checked.
-            If Not daBehavior.Val.Value.Equals(DocumentFormat.OpenXml.Wordprocessing.DocPartBehaviorValues.Page) Then Return False
+            If Not behavior.Val.Value.Equals(DocumentFormat.OpenXml.Wordprocessing.DocPartBehaviorValues.Page) Then Return False
         End Using
         Return True
 
