@@ -122,16 +122,13 @@ Public Class SettingsWorker2_4_2
 	Friend Shared Function GetRoamingBuildingBlocksPath(ByVal subFolder As String) As System.IO.DirectoryInfo
 		' Example: subFolder "16" gives "<ApplicationData>\Microsoft\Document Building
 		' Blocks\1041\16". The folder is not required to exist.
-		Dim relativePath As String = String.Empty
-
-		relativePath = String.Format("Microsoft\Document Building Blocks\1041\{0}", subFolder)
+		Dim relativePath As String = String.Format("Microsoft\Document Building Blocks\1041\{0}", subFolder)
 
 		If String.IsNullOrEmpty(relativePath) Then
 			Return Nothing
 		Else
 			Dim roaming As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData))
-			Dim targetRoaming As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(System.IO.Path.Combine(roaming.FullName, relativePath))
-			Return targetRoaming
+			Return New System.IO.DirectoryInfo(System.IO.Path.Combine(roaming.FullName, relativePath))
 		End If
 	End Function
 

@@ -34,14 +34,14 @@ Public Class SettingsWorker3
 		MyBase.BackupSettingsInner(mode)
 
 		Dim autoSaveIntervalInfo As RegistoryInfo(Of Integer) = WordRegistry(Of Integer).AutosaveInterval.GetRegistoryInfo
-		Dim unsaveDocuments As RegistoryInfo(Of Integer) = WordRegistry(Of Integer).KeepUnsavedChanges.GetRegistoryInfo
+		Dim keepUnsavedChangesInfo As RegistoryInfo(Of Integer) = WordRegistry(Of Integer).KeepUnsavedChanges.GetRegistoryInfo
 		Dim developerToolsInfo As RegistoryInfo(Of Integer) = WordRegistry(Of Integer).DeveloperTools.GetRegistoryInfo
 		Dim accessVbomInfo As RegistoryInfo(Of Integer) = WordRegistry(Of Integer).AccessVBOM.GetRegistoryInfo
 
 		' Values are captured in memory only. Nothing is written to disk, so they are lost when
 		' the process ends.
 		Dim settingValues As New Values With {.AutosaveInterval = autoSaveIntervalInfo.Value, _
-									   .KeepUnsavedChanges = unsaveDocuments.Value, _
+									   .KeepUnsavedChanges = keepUnsavedChangesInfo.Value, _
 									   .DeveloperTools = developerToolsInfo.Value, _
 									   .AccessVBOM = accessVbomInfo.Value}
 

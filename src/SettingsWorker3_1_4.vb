@@ -101,8 +101,7 @@ Public Class SettingsWorker3_1_4
 		' Example: a Documents folder of C:\Users\[UserName]\Documents gives
 		' C:\Users\[UserName]\Documents\My Data Sources.
 		Dim personal As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal))
-		Dim targetPersonal As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(System.IO.Path.Combine(personal.FullName, "My Data Sources"))
-		Return targetPersonal
+		Return New System.IO.DirectoryInfo(System.IO.Path.Combine(personal.FullName, "My Data Sources"))
 	End Function
 
 	''' <summary>

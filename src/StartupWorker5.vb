@@ -23,7 +23,7 @@ Public Class StartupWorker5
                 Case "35"
                     'メール差込み用
                     If TaskDetailIndex = "123" Then
-                        SetDataDataSource(-4)
+                        SetDataDataSource(Word.WdMailMergeActiveRecord.wdFirstRecord)
                     Else
                         SetDataDataSource()
                     End If

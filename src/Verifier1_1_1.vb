@@ -110,9 +110,9 @@ Public Class Verifier1_1_1
 
         ' The real test reads the status saved for this task's project, not the status kept by
         ' WorkOfficeManager.
-        Dim rtctn As RealTestContent = TestManager.Instance.CurrentTestContent
+        Dim realContent As RealTestContent = TestManager.Instance.CurrentTestContent
         Dim lastStatus As Word15Status   '実提出時の最終場ステータス
-        lastStatus = rtctn.LastStatuses(Me.TaskRow.ProjectRow)
+        lastStatus = realContent.LastStatuses(Me.TaskRow.ProjectRow)
 
         ' Same four accepted bodies as in VerifyInner.
         If IsSameMacro(lastStatus, MacroName, AnswerMacroCode_a) = False And IsSameMacro(lastStatus, MacroName, AnswerMacroCode_b) = False And IsSameMacro(lastStatus, MacroName, AnswerMacroCode_c) = False And IsSameMacro(lastStatus, MacroName, AnswerMacroCode_d) = False Then
@@ -139,15 +139,15 @@ Public Class Verifier1_1_1
     ''' example, one extra trailing empty line gives 9 lines against 8 and fails.
     ''' </summary>
     Private Function IsSameMacro(LastStatus As Word15Status, MacroName As String, AnswerMacroCode As List(Of String)) As Boolean
-        Dim dic As Dictionary(Of String, String) = LastStatus.MacroNamesAndBody
-        If Not dic.ContainsKey(MacroName) Then Return False
+        Dim macros As Dictionary(Of String, String) = LastStatus.MacroNamesAndBody
+        If Not macros.ContainsKey(MacroName) Then Return False
         ' The body is split on CR+LF only, so a body using bare LF stays one line and fails
         ' the count check.
-        Dim strAry() As String = Split(dic.Item(MacroName), vbNewLine, , CompareMethod.Binary)
+        Dim bodyLines() As String = Split(macros.Item(MacroName), vbNewLine, , CompareMethod.Binary)
 
-        If strAry Is Nothing Then Return False
+        If bodyLines Is Nothing Then Return False
         'マクロ内の本文行数が一致していなければ不正解
-        If strAry.Count() <> AnswerMacroCode.Count Then Return False
+        If bodyLines.Count() <> AnswerMacroCode.Count Then Return False
 
         'マクロ本文に解答例が残されていないかチェック
         'マクロ内の本文が変更されていないことをチェック
@@ -155,7 +155,7 @@ Public Class Verifier1_1_1
         For i As Integer = 0 To AnswerMacroCode.Count - 1
             ' Equals is an ordinal comparison, so a change in indentation, trailing spaces or
             ' letter case fails.
-            If AnswerMacroCode(i).Equals(strAry(i)) = False Then
+            If AnswerMacroCode(i).Equals(bodyLines(i)) = False Then
                 Return False
             End If
         Next
@@ -194,30 +194,30 @@ Public Class Verifier1_1_1
             ' number of runs fails.
             For runIndex As Integer = 0 To answerDocRuns.Count - 1
 
-                Dim workDocRun As RunProperties = If(workDocRuns(runIndex).RunProperties, New RunProperties())
-                Dim answerDocRun As RunProperties = If(answerDocRuns(runIndex).RunProperties, New RunProperties())
+                Dim workRunProps As RunProperties = If(workDocRuns(runIndex).RunProperties, New RunProperties())
+                Dim answerRunProps As RunProperties = If(answerDocRuns(runIndex).RunProperties, New RunProperties())
 
                 ' 文字の体裁ありの場合
-                If workDocRun.RunFonts Is Nothing Xor answerDocRun.RunFonts Is Nothing Then
+                If workRunProps.RunFonts Is Nothing Xor answerRunProps.RunFonts Is Nothing Then
                     Return False
                 End If
-                If workDocRun.RunFonts IsNot Nothing AndAlso answerDocRun.RunFonts IsNot Nothing Then
+                If workRunProps.RunFonts IsNot Nothing AndAlso answerRunProps.RunFonts IsNot Nothing Then
 
                     'System.Enum型 / EnumValue<T> 型
                     '標準スタイルは「（標準）」
-                    If IsSameVal_OpenXmlSimpleType(workDocRun.RunFonts.Hint, answerDocRun.RunFonts.Hint, Nothing) = False Then
+                    If IsSameVal_OpenXmlSimpleType(workRunProps.RunFonts.Hint, answerRunProps.RunFonts.Hint, Nothing) = False Then
                         Return False
                     End If
 
                     ' System.String 型 / StringValue 型
                     '標準スタイルは「（游明朝）」「（+本文のフォント-日本語）」「（+本文のフォント-英数字）」
-                    If IsSameVal_OpenXmlSimpleType(workDocRun.RunFonts.Ascii, answerDocRun.RunFonts.Ascii, Nothing) = False Then
+                    If IsSameVal_OpenXmlSimpleType(workRunProps.RunFonts.Ascii, answerRunProps.RunFonts.Ascii, Nothing) = False Then
                         Return False
                     End If
 
                     ' System.String 型 / StringValue 型
                     '標準スタイルは「（游明朝）」「（+本文のフォント-日本語）」「（+本文のフォント-英数字）」
-                    If IsSameVal_OpenXmlSimpleType(workDocRun.RunFonts.EastAsia, answerDocRun.RunFonts.EastAsia, Nothing) = False Then
+                    If IsSameVal_OpenXmlSimpleType(workRunProps.RunFonts.EastAsia, answerRunProps.RunFonts.EastAsia, Nothing) = False Then
                         Return False
                     End If
 
@@ -225,13 +225,13 @@ Public Class Verifier1_1_1
 
                 ' フォントサイズ
                 ' 「サイズ」
-                If workDocRun.FontSize Is Nothing Xor answerDocRun.FontSize Is Nothing Then
+                If workRunProps.FontSize Is Nothing Xor answerRunProps.FontSize Is Nothing Then
                     Return False
                 End If
-                If workDocRun.FontSize IsNot Nothing AndAlso answerDocRun.FontSize IsNot Nothing Then
+                If workRunProps.FontSize IsNot Nothing AndAlso answerRunProps.FontSize IsNot Nothing Then
 
                     ' StringValue 型 / 半ポイント単位なので 2 で割ってください / HpsMeasureType 型
-                    If IsSameVal_OpenXmlSimpleType(workDocRun.FontSize.Val, answerDocRun.FontSize.Val, Nothing) = False Then
+                    If IsSameVal_OpenXmlSimpleType(workRunProps.FontSize.Val, answerRunProps.FontSize.Val, Nothing) = False Then
                         Return False
                     End If
 
@@ -239,13 +239,13 @@ Public Class Verifier1_1_1
 
                 ' フォントサイズ (複合文字)
                 ' 「サイズ」
-                If workDocRun.FontSizeComplexScript Is Nothing Xor answerDocRun.FontSizeComplexScript Is Nothing Then
+                If workRunProps.FontSizeComplexScript Is Nothing Xor answerRunProps.FontSizeComplexScript Is Nothing Then
                     Return False
                 End If
-                If workDocRun.FontSizeComplexScript IsNot Nothing AndAlso answerDocRun.FontSizeComplexScript IsNot Nothing Then
+                If workRunProps.FontSizeComplexScript IsNot Nothing AndAlso answerRunProps.FontSizeComplexScript IsNot Nothing Then
 
                     ' StringValue 型 / 半ポイント単位なので 2 で割ってください / HpsMeasureType 型
-                    If IsSameVal_OpenXmlSimpleType(workDocRun.FontSizeComplexScript.Val, answerDocRun.FontSizeComplexScript.Val, Nothing) = False Then
+                    If IsSameVal_OpenXmlSimpleType(workRunProps.FontSizeComplexScript.Val, answerRunProps.FontSizeComplexScript.Val, Nothing) = False Then
                         Return False
                     End If
                 End If

@@ -25,29 +25,29 @@ Public Class Verifier2_1_1
         ' Each target uses the first paragraph found for it. 「vino blanco」 is checked run by run
         ' as 「vino 」「b」「lanco」, while 「vino tinto」 and 「tinto」 are each checked as a single run.
         For Each targetText In TargetRunTexts
-            Dim rasts = WorkDocument.GetParagraphs(targetText, True, False, True)
+            Dim paragraphs = WorkDocument.GetParagraphs(targetText, True, False, True)
             Select Case targetText
                 Case TargetRunTexts(0)
-                    If checkLanguages("vino ", rasts(0)) = False Then Return False
-                    If checkLanguages("b", rasts(0)) = False Then Return False
-                    If checkLanguages("lanco", rasts(0)) = False Then Return False
+                    If checkLanguages("vino ", paragraphs(0)) = False Then Return False
+                    If checkLanguages("b", paragraphs(0)) = False Then Return False
+                    If checkLanguages("lanco", paragraphs(0)) = False Then Return False
                 Case TargetRunTexts(2)
                     ' For 「blanco」 the last run whose text matches is checked, so where the split
                     ' appears twice in the paragraph the later one is used.
-                    If checkLanguages_last("b", rasts(0)) = False Then Return False
-                    If checkLanguages_last("lanco", rasts(0)) = False Then Return False
+                    If checkLanguages_last("b", paragraphs(0)) = False Then Return False
+                    If checkLanguages_last("lanco", paragraphs(0)) = False Then Return False
                 Case Else
-                    If checkLanguages(targetText, rasts(0)) = False Then Return False
+                    If checkLanguages(targetText, paragraphs(0)) = False Then Return False
             End Select
         Next
 
         Return True
     End Function
 
-    Private Function checkLanguages(targetText As String, pra As Paragraph) As Boolean
+    Private Function checkLanguages(targetText As String, targetParagraph As Paragraph) As Boolean
         ' A run matches only when its first text node equals targetText exactly, so the words must
         ' be split into runs this same way.
-        Dim targetRun = pra.Descendants(Of Run).Where(Function(r) r.Elements(Of Text).FirstOrDefault() IsNot Nothing AndAlso targetText.Equals(r.Elements(Of Text).FirstOrDefault().Text)).FirstOrDefault()
+        Dim targetRun = targetParagraph.Descendants(Of Run).Where(Function(r) r.Elements(Of Text).FirstOrDefault() IsNot Nothing AndAlso targetText.Equals(r.Elements(Of Text).FirstOrDefault().Text)).FirstOrDefault()
         If targetRun Is Nothing Then Return False
         Dim lang = targetRun.Descendants(Of Languages)().FirstOrDefault()
         If lang Is Nothing Then Return False
@@ -56,8 +56,8 @@ Public Class Verifier2_1_1
         Return True
     End Function
 
-    Private Function checkLanguages_last(targetText As String, pra As Paragraph) As Boolean
-        Dim targetRun = pra.Descendants(Of Run).Where(Function(r) r.Elements(Of Text).LastOrDefault() IsNot Nothing AndAlso targetText.Equals(r.Elements(Of Text).LastOrDefault().Text)).LastOrDefault()
+    Private Function checkLanguages_last(targetText As String, targetParagraph As Paragraph) As Boolean
+        Dim targetRun = targetParagraph.Descendants(Of Run).Where(Function(r) r.Elements(Of Text).LastOrDefault() IsNot Nothing AndAlso targetText.Equals(r.Elements(Of Text).LastOrDefault().Text)).LastOrDefault()
         If targetRun Is Nothing Then Return False
         Dim lang = targetRun.Descendants(Of Languages)().FirstOrDefault()
         If lang Is Nothing Then Return False

@@ -32,12 +32,12 @@ Public Class Verifier2_1_4
         For i As Integer = 0 To list1.Count() - 1
             ' 段落記号の文字書式が原典と同じか
             Dim p1 = list1(i)
-            Dim p1CharFormat = p1.ParagraphProperties
-            Dim p1CharFont = p1CharFormat.ParagraphMarkRunProperties
+            Dim p1Props = p1.ParagraphProperties
+            Dim p1CharFont = p1Props.ParagraphMarkRunProperties
 
             Dim p2 = list2(i)
-            Dim p2CharFormat = p2.ParagraphProperties
-            Dim p2CharFont = p2CharFormat.ParagraphMarkRunProperties
+            Dim p2Props = p2.ParagraphProperties
+            Dim p2CharFont = p2Props.ParagraphMarkRunProperties
 
             ' Bold, complex-script bold, caps, small caps and size of each paragraph mark are
             ' compared with the answer's.
@@ -63,26 +63,26 @@ Public Class Verifier2_1_4
 
             ' Only direct runs are read, so runs inside the hyperlink are not seen.
             If p1.Elements(Of Run)().FirstOrDefault() IsNot Nothing Then
-                Dim run1CharFormat = p1.Elements(Of Run)().FirstOrDefault().RunProperties.RunFonts
-                Dim run2CharFormat = p2.Elements(Of Run)().FirstOrDefault().RunProperties.RunFonts
+                Dim run1Fonts = p1.Elements(Of Run)().FirstOrDefault().RunProperties.RunFonts
+                Dim run2Fonts = p2.Elements(Of Run)().FirstOrDefault().RunProperties.RunFonts
 
                 ' Any asciiTheme on the work run fails regardless of the answer, while
                 ' eastAsiaTheme and hAnsiTheme must equal the answer's.
-                If run1CharFormat.AsciiTheme IsNot Nothing Then Return False
-                If Not IsSameVal_OpenXmlSimpleType(run1CharFormat.EastAsiaTheme, run2CharFormat.EastAsiaTheme, Nothing) Then Return False
-                If Not IsSameVal_OpenXmlSimpleType(run1CharFormat.HighAnsiTheme, run2CharFormat.HighAnsiTheme, Nothing) Then Return False
+                If run1Fonts.AsciiTheme IsNot Nothing Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(run1Fonts.EastAsiaTheme, run2Fonts.EastAsiaTheme, Nothing) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(run1Fonts.HighAnsiTheme, run2Fonts.HighAnsiTheme, Nothing) Then Return False
 
 
             End If
 
             ' タブ位置
-            If Not IsSameTabs(p1CharFormat.Tabs, p2CharFormat.Tabs) Then Return False
+            If Not IsSameTabs(p1Props.Tabs, p2Props.Tabs) Then Return False
 
-            Dim sJi1 = GetText(p1.GetFirstChild(Of Hyperlink)())
-            Dim sJi2 = GetText(p2.GetFirstChild(Of Hyperlink)())
+            Dim workLinkText = GetText(p1.GetFirstChild(Of Hyperlink)())
+            Dim answerLinkText = GetText(p2.GetFirstChild(Of Hyperlink)())
 
             ' The hyperlink text must match exactly, compared ordinally and case-sensitively.
-            If sJi1.Equals(sJi2) = False Then Return False
+            If workLinkText.Equals(answerLinkText) = False Then Return False
 
         Next
         Return True

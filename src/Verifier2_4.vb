@@ -92,7 +92,7 @@ Public Class Verifier2_4_1
         If StartRun Is Nothing Then Return Nothing
 
         ' Indexes count all descendant runs of the paragraph, in document order.
-        Dim StartIndex = Zalrovan.Mos.Mos2019.Core.EnumerableExtensions.IndexOf(R1, StartRun)
+        Dim StartIndex = R1.IndexOf(StartRun)
 
         ' “フィールドの終了(end)” の存在する index を取得する
         ' FieldCharプロパティのFieldCharTypeプロパティが"FieldCharValues.End"
@@ -107,10 +107,10 @@ Public Class Verifier2_4_1
 
         If EndRun Is Nothing Then Return Nothing
 
-        Dim EndIndex = Zalrovan.Mos.Mos2019.Core.EnumerableExtensions.IndexOf(R1, EndRun)
+        Dim EndIndex = R1.IndexOf(EndRun)
 
         ' 対象段落内のRun要素で2要素のindex範囲内にあるものを抽出
-        Dim MergeFieldRuns As IEnumerable(Of Run) = R1.Where(Function(r) StartIndex < Zalrovan.Mos.Mos2019.Core.EnumerableExtensions.IndexOf(R1, r) AndAlso Zalrovan.Mos.Mos2019.Core.EnumerableExtensions.IndexOf(R1, r) < EndIndex)
+        Dim MergeFieldRuns As IEnumerable(Of Run) = R1.Where(Function(r) StartIndex < R1.IndexOf(r) AndAlso R1.IndexOf(r) < EndIndex)
 
         ' Both bounds are exclusive, leaving out the marker runs themselves. The Where is
         ' deferred and calls IndexOf per run, so its cost grows with the square of the run

@@ -5,7 +5,7 @@ Imports Zalrovan.Mos.Mos2019.Core
 
 ''' <summary>
 ''' Checks the building-blocks template in the user's Documents folder. It needs a block named
-''' PartCategoryName in category CategoryName, in the document-parts gallery, inserted as content
+''' PartName in category CategoryName, in the document-parts gallery, inserted as content
 ''' only, with body text equal to InnerText.
 ''' </summary>
 Public Class Verifier2_4_3
@@ -14,7 +14,7 @@ Public Class Verifier2_4_3
     Const BuildingBlocksFileName As String = "Mogi2_Building Blocks.dotx"
     ' 利用する文書パーツ情報
     Const InnerText As String = "東京都港区青山一丁目ＸＸ番ワード電機株式会社代表取締役社長　淀川　親太"
-    Const PartCategoryName As String = "署名"
+    Const PartName As String = "署名"
     Const CategoryName As String = "全般"
 
     Protected Overrides Function VerifyInner() As Boolean
@@ -53,7 +53,7 @@ Public Class Verifier2_4_3
 
             ' 文書パーツが追加されていて、必要な情報を保持していることを確認する
             Dim name As DocPartName = document.MainDocumentPart.GlossaryDocumentPart.RootElement.Descendants(Of DocPartName).Where(
-                Function(n) If(n.Val Is Nothing, False, n.Val.Value = PartCategoryName)).FirstOrDefault
+                Function(n) If(n.Val Is Nothing, False, n.Val.Value = PartName)).FirstOrDefault
             ' Only the first block with this name is checked, and a name element without a value
             ' never matches.
             If name Is Nothing Then

@@ -16,25 +16,25 @@ Public Class Verifier2_5_2
     Protected Overrides Function VerifyInner() As Boolean
 
         '作業結果文書の規定のフォントのチェック
-        Dim ResStyles As DocumentFormat.OpenXml.Wordprocessing.Styles =
+        Dim ResStyles As Styles =
             WorkDocument.Document.MainDocumentPart.StyleDefinitionsPart.Styles
-        Dim ResDefaults As DocumentFormat.OpenXml.Wordprocessing.DocDefaults = ResStyles.DocDefaults
-        Dim ResRunProp As DocumentFormat.OpenXml.Wordprocessing.RunPropertiesDefault = ResDefaults.RunPropertiesDefault
+        Dim ResDefaults As DocDefaults = ResStyles.DocDefaults
+        Dim ResRunProp As RunPropertiesDefault = ResDefaults.RunPropertiesDefault
         If ResRunProp Is Nothing Then
             Return False
         End If
-        Dim ResBase As DocumentFormat.OpenXml.Wordprocessing.RunPropertiesBaseStyle = ResRunProp.RunPropertiesBaseStyle
+        Dim ResBase As RunPropertiesBaseStyle = ResRunProp.RunPropertiesBaseStyle
         ' An explicit East Asian default font is required; defaults with none set fail here.
         If ResBase.RunFonts.EastAsia Is Nothing Then
             Return False
         End If
 
         '回答文書の規定のフォントのチェック
-        Dim AnsStyles As DocumentFormat.OpenXml.Wordprocessing.Styles =
+        Dim AnsStyles As Styles =
             AnswerDocument.Document.MainDocumentPart.StyleDefinitionsPart.Styles
-        Dim AnsDefaults As DocumentFormat.OpenXml.Wordprocessing.DocDefaults = AnsStyles.DocDefaults
-        Dim AnsRunProp As DocumentFormat.OpenXml.Wordprocessing.RunPropertiesDefault = AnsDefaults.RunPropertiesDefault
-        Dim AnsBase As DocumentFormat.OpenXml.Wordprocessing.RunPropertiesBaseStyle = AnsRunProp.RunPropertiesBaseStyle
+        Dim AnsDefaults As DocDefaults = AnsStyles.DocDefaults
+        Dim AnsRunProp As RunPropertiesDefault = AnsDefaults.RunPropertiesDefault
+        Dim AnsBase As RunPropertiesBaseStyle = AnsRunProp.RunPropertiesBaseStyle
 
         If Not IsSameVal_OpenXmlSimpleType(ResBase.RunFonts.AsciiTheme, AnsBase.RunFonts.AsciiTheme, Nothing) Then
             Return False
@@ -86,7 +86,7 @@ Public Class Verifier2_5_2
 
             ' Any font-table entry named exactly FontName fails, and half-width characters must
             ' match too.
-            For Each Font As DocumentFormat.OpenXml.Wordprocessing.Font In NormalDocument.MainDocumentPart.FontTablePart.Fonts
+            For Each Font As Font In NormalDocument.MainDocumentPart.FontTablePart.Fonts
                 If Font.Name.Value.Equals(FontName) Then
                     Return False
                 End If

@@ -8,9 +8,9 @@ Public Class Verifier3_4_1
 	Protected Overrides Function VerifyInner() As Boolean
 		' The paragraph checked is the one right after the heading, and its properties must
 		' hold WidowControl.
-		Dim elem As Paragraph = CType(WorkDocument.GetParagraph(TargetText, False, True, True)?.NextSibling(), Paragraph)
-           Dim paraWork = elem?.ParagraphProperties
-		Dim widow As WidowControl = paraWork?.GetFirstChild(Of WidowControl)()
+		Dim nextParagraph As Paragraph = CType(WorkDocument.GetParagraph(TargetText, False, True, True)?.NextSibling(), Paragraph)
+           Dim workProps = nextParagraph?.ParagraphProperties
+		Dim widow As WidowControl = workProps?.GetFirstChild(Of WidowControl)()
 
 		If widow Is Nothing Then Return False
 

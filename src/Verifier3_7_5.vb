@@ -20,11 +20,6 @@ Public Class Verifier3_7_5
         }
 
     ''' <inheritdoc />
-    Public Sub New()
-        MyBase.New()
-    End Sub
-
-    ''' <inheritdoc />
     Protected Overrides Function VerifyInner() As Boolean
 
         ' Each listed text must locate a paragraph, and the first one not found fails the check.

@@ -104,10 +104,10 @@ Public Class Verifier5_2_4
     ''' </summary>
     Private Function GetCombinedInstrText(rootNode As OpenXmlElement) As String
 
-        Dim checks As IEnumerable(Of FieldCode) = rootNode.Descendants(Of FieldCode)()
+        Dim fieldCodes As IEnumerable(Of FieldCode) = rootNode.Descendants(Of FieldCode)()
         Dim sb As New StringBuilder()
 
-        For Each c As FieldCode In checks
+        For Each c As FieldCode In fieldCodes
             If Not c.InnerText.Contains("PAGEREF") Then
                 sb.Append(c.InnerText)
             End If
@@ -120,20 +120,20 @@ Public Class Verifier5_2_4
     '索引だけを抽出する処理
     Private Function GetSakuinParagraphs(startParagraph As Paragraph) As IEnumerable(Of Paragraph)
 
-        Dim r As New List(Of Paragraph)()
-        Dim _p As Paragraph = startParagraph
+        Dim result As New List(Of Paragraph)()
+        Dim current As Paragraph = startParagraph
 
         'テキストのない段落、または最初のフィールド文字がフィールド終了の段落が続く間を索引とする
-        _p = _p.NextSibling(Of Paragraph)()
+        current = current.NextSibling(Of Paragraph)()
         ' startParagraph itself is never collected. Collection continues while a paragraph has no
         ' text, or its first field character ends a field. A paragraph with text and no field
         ' character stops it.
-        While (_p.Descendants(Of Text)().FirstOrDefault() Is Nothing) OrElse ((_p.Descendants(Of FieldChar)().FirstOrDefault() IsNot Nothing) AndAlso _p.Descendants(Of FieldChar)().FirstOrDefault().FieldCharType.Value = FieldCharValues.End)
-            r.Add(_p)
-            _p = _p.NextSibling(Of Paragraph)()
+        While (current.Descendants(Of Text)().FirstOrDefault() Is Nothing) OrElse ((current.Descendants(Of FieldChar)().FirstOrDefault() IsNot Nothing) AndAlso current.Descendants(Of FieldChar)().FirstOrDefault().FieldCharType.Value = FieldCharValues.End)
+            result.Add(current)
+            current = current.NextSibling(Of Paragraph)()
         End While
 
-        Return r
+        Return result
 
     End Function
 

@@ -38,12 +38,12 @@ Public Class Verifier5_4_1
         ' Letters are accepted, while other merge document types such as envelopes or labels fail.
         If Not MailMerge.MainDocumentType.Val.Value = MailMergeDocumentValues.FormLetter Then Return False
         If MailMerge.ConnectString Is Nothing Then Return False
-        Dim MailmergeStr As String = MailMerge.ConnectString.Val.Value
+        Dim connectionString As String = MailMerge.ConnectString.Val.Value
 
         ' Captures up to the first semicolon. For example, "Provider=x;Data Source=a.xlsx;Mode=y"
         ' gives "a.xlsx". With no trailing semicolon there is no match, the group is empty, and
         ' the check fails.
-        Dim m As Match = Regex.Match(MailmergeStr, "Data Source=(?<DataSource>[^;]*);")
+        Dim m As Match = Regex.Match(connectionString, "Data Source=(?<DataSource>[^;]*);")
         Dim DataSourceString As String = m.Groups("DataSource").Value
         If String.IsNullOrEmpty(DataSourceString) Then Return False
         Dim DataSourceInfo As New FileInfo(DataSourceString)
@@ -58,9 +58,9 @@ Public Class Verifier5_4_1
         If TargetParagraph Is Nothing Then Return False
         Dim Runs As IEnumerable(Of Run) = GetRuns(TargetParagraph)
         If Runs Is Nothing Then Return False
-        Dim MultiInstext As String = GetRunsText(Runs)
+        Dim instructionText As String = GetRunsText(Runs)
         ' Exact match, including the leading and trailing spaces of the field code.
-        If Not MultiInstext.Equals(AnswerText) Then Return False
+        If Not instructionText.Equals(AnswerText) Then Return False
 
         Return True
     End Function
@@ -70,14 +70,14 @@ Public Class Verifier5_4_1
     ''' the paragraph, or Nothing if either mark is missing.
     ''' </summary>
     Private Function GetRuns(ByVal paragraph As Paragraph) As IEnumerable(Of Run)
-        Dim FiledCharRuns As IEnumerable(Of Run) = paragraph.Descendants(Of Run)()
-        Dim StartRun As Run = FiledCharRuns.FirstOrDefault(Function(r)
+        Dim paragraphRuns As IEnumerable(Of Run) = paragraph.Descendants(Of Run)()
+        Dim StartRun As Run = paragraphRuns.FirstOrDefault(Function(r)
                                                                Dim FieldChar As FieldChar = r.Descendants(Of FieldChar).FirstOrDefault()
                                                                Return FieldChar IsNot Nothing AndAlso FieldChar.FieldCharType.Value = FieldCharValues.Begin
                                                            End Function
         )
         If StartRun Is Nothing Then Return Nothing
-        Dim StartRunIndex As Integer = FiledCharRuns.IndexOf(StartRun)
+        Dim StartRunIndex As Integer = paragraphRuns.IndexOf(StartRun)
         ' The last separate is used, so with several fields in one paragraph the span covers all
         ' of their instruction runs.
         Dim EndRun As Run = paragraph.Descendants(Of Run)().LastOrDefault(Function(r)
@@ -86,11 +86,10 @@ Public Class Verifier5_4_1
                                                   End Function
         )
         If EndRun Is Nothing Then Return Nothing
-        Dim EndRunIndex As Integer = FiledCharRuns.IndexOf(EndRun)
-        Dim HayaRuns As IEnumerable(Of Run) = FiledCharRuns.Where(Function(r)
-                                                                      Return StartRunIndex < FiledCharRuns.IndexOf(r) AndAlso FiledCharRuns.IndexOf(r) < EndRunIndex
-                                                                  End Function)
-        Return HayaRuns
+        Dim EndRunIndex As Integer = paragraphRuns.IndexOf(EndRun)
+        Return paragraphRuns.Where(Function(r)
+                                       Return StartRunIndex < paragraphRuns.IndexOf(r) AndAlso paragraphRuns.IndexOf(r) < EndRunIndex
+                                   End Function)
     End Function
 
     ''' <summary>
@@ -99,8 +98,8 @@ Public Class Verifier5_4_1
     Private Function GetRunsText(ByVal Runs As IEnumerable(Of Run)) As String
         Dim Sb As New StringBuilder
 
-        For Each runs2 As Run In Runs
-            Dim InnerText As String = runs2.InnerText
+        For Each item As Run In Runs
+            Dim InnerText As String = item.InnerText
             If InnerText IsNot Nothing Then Sb.Append(InnerText)
         Next
         Return Sb.ToString()

@@ -12,7 +12,7 @@ Imports Zalrovan.Mos.Mos2019.Core
 ''' 問題「6-5-1」の検証を行う機能を提供します。
 ''' </summary>
 Public Class Verifier5_5_1
-    Inherits Zalrovan.Mos.Mos2019.Core.AbstractWordprocessingDocumentVerifier
+    Inherits AbstractWordprocessingDocumentVerifier
 
 
     ''' <summary>
@@ -47,45 +47,45 @@ Public Class Verifier5_5_1
 
         'ドキュメント保護がされている
         '保護の種類が「読み取り専用」かチェック
-        If docProtectWork.Edit.Value.Equals(DocumentFormat.OpenXml.Wordprocessing.DocumentProtectionValues.ReadOnly) = False Then Return False
+        If docProtectWork.Edit.Value.Equals(DocumentProtectionValues.ReadOnly) = False Then Return False
 
         'ドキュメント保護チェックボックス「保護を適用する」参照チェック・検証
-        If docProtectWork.Enforcement.Value.Equals(True) = False Then Return False
+        If Not docProtectWork.Enforcement.Value Then Return False
 
 
         'ドキュメント保護の暗号化の検証
         '保護の種類で暗号化の更新・表示が無ければOK
-        If docProtectWork.Formatting Is Nothing = False Then Return False
+        If docProtectWork.Formatting IsNot Nothing Then Return False
         ' A salt goes with a protection password hash, so a protection set with a password fails.
-        If docProtectWork.Salt Is Nothing = False Then Return False
+        If docProtectWork.Salt IsNot Nothing Then Return False
 
 
         '作業「問題文書01.docx」の編集可能範囲を、指定の段落から検索する
-        Dim tParagraph = Me.WorkDocument.GetParagraph(TargetStartText, False, False, True)
+        Dim startParagraph = Me.WorkDocument.GetParagraph(TargetStartText, False, False, True)
 
         'ID・名前情報の探索・検証
-        Dim prp = tParagraph.Descendants(Of PermStart).FirstOrDefault
+        Dim startPerm = startParagraph.Descendants(Of PermStart).FirstOrDefault
 
         'IDいずれかの検索に失敗したときNG
-        If prp Is Nothing Then Return False
+        If startPerm Is Nothing Then Return False
         'グループ指定
-        If prp.EditorGroup.Value.Equals(RangePermissionEditingGroupValues.Everyone) = False Then Return False
+        If startPerm.EditorGroup.Value.Equals(RangePermissionEditingGroupValues.Everyone) = False Then Return False
 
 
         'ドキュメント保護の検証・終わりIDを指定する
         '------------------------------------------------------------------------------------
-        Dim tParagraph2 = Me.WorkDocument.GetParagraph(TargetEndText, True, False, True)
+        Dim endParagraph = Me.WorkDocument.GetParagraph(TargetEndText, True, False, True)
 
 
         '終わりのID情報
-        Dim prpEndID = tParagraph2.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.PermEnd).FirstOrDefault
+        Dim endPerm = endParagraph.Descendants(Of PermEnd).FirstOrDefault
 
 
         'IDいずれかの検索に失敗したときNG
-        If prpEndID Is Nothing Then Return False
+        If endPerm Is Nothing Then Return False
 
         'IDが開始範囲と一致しないとき
-        If Not prp.Id.Equals(prpEndID.Id) Then Return False
+        If Not startPerm.Id.Equals(endPerm.Id) Then Return False
 
 
         '全ての品質基準が合格なので結果Trueを返す
